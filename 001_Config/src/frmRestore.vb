@@ -74,7 +74,7 @@ Public Class frmRestore
 
         ' Restores only into an existing folder for which HasFile reports False, so nothing is
         ' overwritten.
-        If strTarget.Length > 0 AndAlso MiniBackup.JaldetorIO.Directory.Exists(strTarget) Then
+        If strTarget.Length > 0 AndAlso Delimon.Win32.IO.Directory.Exists(strTarget) Then
             If MiniBackup.Common.HasFile(strTarget) = False Then
                 If _strSelectedPoint.Length > 0 Then
                     ' Find returns the first point with this name, so full backups are expected to
@@ -133,11 +133,11 @@ Public Class frmRestore
     Private Function Restore(ByVal strBackup As String, ByVal strTarget As String, ByVal boolUnGZip As Boolean, ByVal boolUnBZip2 As Boolean, ByVal boolMD5 As Boolean, ByVal strPointName As String, ByVal lstFailed As List(Of String)) As Boolean
         Dim boolFailed As Boolean = False
 
-        If MiniBackup.JaldetorIO.Directory.Exists(strBackup) Then
+        If Delimon.Win32.IO.Directory.Exists(strBackup) Then
             ' On recursion, the target subdirectory is created here.
-            If MiniBackup.JaldetorIO.Directory.Exists(strTarget) = False Then
+            If Delimon.Win32.IO.Directory.Exists(strTarget) = False Then
                 Try
-                    MiniBackup.JaldetorIO.Directory.CreateDirectory(strTarget)
+                    Delimon.Win32.IO.Directory.CreateDirectory(strTarget)
                 Catch ex As Exception
                     boolFailed = True
                     MsgBox("Das Zielverzeichnis konnte nicht erstellt werden:" & vbNewLine & _
@@ -152,10 +152,10 @@ Public Class frmRestore
                 Dim dictHashes As Dictionary(Of String, String) = Nothing 'MD5
 
                 If boolMD5 Then dictHashes = MiniBackup.Common.GetHashes(strBackup)
-                For Each file As String In MiniBackup.JaldetorIO.Directory.GetFiles(strBackup)
-                    Dim strFileNeu As String = MiniBackup.JaldetorIO.Path.Combine(strTarget, MiniBackup.JaldetorIO.Path.GetFileName(file))
+                For Each file As String In Delimon.Win32.IO.Directory.GetFiles(strBackup)
+                    Dim strFileNeu As String = Delimon.Win32.IO.Path.Combine(strTarget, Delimon.Win32.IO.Path.GetFileName(file))
                     Dim strFileAlt As String = file
-                    Dim fileold As New MiniBackup.JaldetorIO.FileInfo(file)
+                    Dim fileold As New Delimon.Win32.IO.FileInfo(file)
                     Dim boolReadFile As Boolean = True
 
                     'Löschmarker
@@ -168,13 +168,13 @@ Public Class frmRestore
                             boolReadFile = False
                             If MiniBackup.Common.IsDeletedMarker(fileold.FullName) Then
                                 Dim strTempOld As String = strFileNeu.Substring(0, strFileNeu.Length - ".Im_Quellverzeichnis_gelöscht".Length)
-                                If MiniBackup.JaldetorIO.File.Exists(strTempOld) Then
-                                    With New MiniBackup.JaldetorIO.FileInfo(strTempOld)
+                                If Delimon.Win32.IO.File.Exists(strTempOld) Then
+                                    With New Delimon.Win32.IO.FileInfo(strTempOld)
                                         ' The attributes are reset first so a read-only file from
                                         ' an earlier point can be deleted.
                                         .Attributes = IO.FileAttributes.Normal
                                     End With
-                                    MiniBackup.JaldetorIO.File.Delete(strTempOld)
+                                    Delimon.Win32.IO.File.Delete(strTempOld)
                                 End If
                             End If
                         End If
@@ -184,13 +184,13 @@ Public Class frmRestore
                     End If
 
                     If boolReadFile Then
-                        Dim strStream As IO.Stream = MiniBackup.JaldetorIO.File.OpenRead(file)
+                        Dim strStream As IO.Stream = Delimon.Win32.IO.File.OpenRead(file)
                         Dim fileWrite As IO.Stream = Nothing
-                        Dim fileinfo As MiniBackup.JaldetorIO.FileInfo = Nothing
+                        Dim fileinfo As Delimon.Win32.IO.FileInfo = Nothing
                         ' The source is checked under its stored name, before decompression. For
                         ' example, "a.txt.gz.Im_Quellverzeichnis_gelöscht" is looked up as
                         ' "a.txt.gz", and the restored file later as "a.txt".
-                        Dim strhashcheck As String = MiniBackup.JaldetorIO.Path.GetFileName(strFileAlt)
+                        Dim strhashcheck As String = Delimon.Win32.IO.Path.GetFileName(strFileAlt)
 
                         'MD5
                         If boolMD5 AndAlso dictHashes.ContainsKey(strhashcheck) Then
@@ -233,10 +233,10 @@ Write:
                                 Dim intRead As Integer = 0
                                 Dim bytBuffer(intChunkBig - 1) As Byte
 
-                                fileinfo = New MiniBackup.JaldetorIO.FileInfo(strFileNeu)
+                                fileinfo = New Delimon.Win32.IO.FileInfo(strFileNeu)
                                 ' Replaces the copy restored from an earlier point.
-                                If fileinfo.Exists Then MiniBackup.JaldetorIO.File.Delete(strFileNeu)
-                                fileWrite = MiniBackup.JaldetorIO.File.Open(strFileNeu, IO.FileMode.Create, IO.FileAccess.Write)
+                                If fileinfo.Exists Then Delimon.Win32.IO.File.Delete(strFileNeu)
+                                fileWrite = Delimon.Win32.IO.File.Open(strFileNeu, IO.FileMode.Create, IO.FileAccess.Write)
                                 Do
                                     intRead = strStream.Read(bytBuffer, 0, bytBuffer.Length)
                                     If intRead > 0 Then fileWrite.Write(bytBuffer, 0, intRead)
@@ -256,8 +256,8 @@ Write:
 
                             'MD5
                             If boolMD5 Then
-                                strhashcheck = MiniBackup.JaldetorIO.Path.GetFileName(strFileNeu)
-                                fileWrite = MiniBackup.JaldetorIO.File.OpenRead(strFileNeu)
+                                strhashcheck = Delimon.Win32.IO.Path.GetFileName(strFileNeu)
+                                fileWrite = Delimon.Win32.IO.File.OpenRead(strFileNeu)
                                 If dictHashes.ContainsKey(strhashcheck) Then
                                     If MiniBackup.Common.ComputeMD5(fileWrite).Equals(dictHashes(strhashcheck)) = False Then
                                         boolReadFile = False
@@ -277,11 +277,11 @@ Write:
                 ' Subdirectories are restored only if every file here succeeded and nothing was
                 ' cancelled. One failed write skips the whole subtree.
                 If boolFailed = False AndAlso _boolCancelRestore = False Then
-                    For Each directory As String In MiniBackup.JaldetorIO.Directory.GetDirectories(strBackup)
+                    For Each directory As String In Delimon.Win32.IO.Directory.GetDirectories(strBackup)
                         ' The incremental store is not restored as a folder; its points are
                         ' applied through IncrementalPoints.
-                        If (MiniBackup.JaldetorIO.Path.GetFileName(directory).Equals(".Inkrementelle Sicherungen", StringComparison.OrdinalIgnoreCase)) = False Then
-                            Dim strNeu As String = MiniBackup.JaldetorIO.Path.Combine(strTarget, MiniBackup.JaldetorIO.Path.GetFileName(directory))
+                        If (Delimon.Win32.IO.Path.GetFileName(directory).Equals(".Inkrementelle Sicherungen", StringComparison.OrdinalIgnoreCase)) = False Then
+                            Dim strNeu As String = Delimon.Win32.IO.Path.Combine(strTarget, Delimon.Win32.IO.Path.GetFileName(directory))
                             ' Checksum errors reach the caller only through lstFailed. The return
                             ' value reflects only directory creation and write errors.
                             boolFailed = boolFailed Or (Restore(directory, strNeu, boolUnGZip, boolUnBZip2, boolMD5, strPointName, lstFailed) = False)
@@ -303,11 +303,11 @@ Write:
     Private Sub RestoreFinished(ByVal boolRestored As Boolean, ByVal lstFailed As List(Of String))
         ' The log sits next to the program. It is written even when empty, which clears the
         ' previous run's errors, and it is opened only when errors occurred.
-        Dim strFileName As String = MiniBackup.JaldetorIO.Path.Combine(My.Application.Info.DirectoryPath, "wiederherstellungsfehler.txt")
+        Dim strFileName As String = Delimon.Win32.IO.Path.Combine(My.Application.Info.DirectoryPath, "wiederherstellungsfehler.txt")
 
         btnRestore.Text = "Wiederherstellung starten"
         ShowCurrentFile("")
-        MiniBackup.JaldetorIO.File.WriteAllLines(strFileName, lstFailed.ToArray, System.Text.Encoding.UTF8)
+        Delimon.Win32.IO.File.WriteAllLines(strFileName, lstFailed.ToArray, System.Text.Encoding.UTF8)
         If lstFailed.Count > 0 Then Process.Start(strFileName)
     End Sub
 #End Region

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Text
 
 Imports MiniBackup.Common
-Imports MiniBackup.JaldetorIO
+Imports Delimon.Win32.IO
 Imports System.Diagnostics
 
 Public Class frmSettings
@@ -113,11 +113,11 @@ Public Class frmSettings
 
         Me.chkMarkDeleted.Checked = bdrDir.MarkDeleted
 
-        Me.chkMethod_Archive_Keep.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.Archive_Keep)
-        Me.chkMethod_Archive_Reset.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.Archive_Reset)
-        Me.chkMethod_Date_Different.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.Date_Different)
+        Me.chkMethod_Archive_Keep.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.ArchiveBit_Keep)
+        Me.chkMethod_Archive_Reset.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.ArchiveBit_Reset)
+        Me.chkMethod_Date_Different.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.Date_NotEqual)
         Me.chkMethod_Date_Newer.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.Date_Newer)
-        Me.chkMethod_Size.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.Size_Different)
+        Me.chkMethod_Size.Checked = bdrDir.Methods.Contains(BackupDir.MethodEnum.Size_NotEqual)
 
         Me.chkBZip2.Checked = bdrDir.BZip2
         Me.chkGZip.Checked = bdrDir.GZip
@@ -165,19 +165,19 @@ Public Class frmSettings
 
         bdrDir.Methods.Clear()
         If Me.chkMethod_Archive_Keep.Checked Then
-            bdrDir.Methods.Add(BackupDir.MethodEnum.Archive_Keep)
+            bdrDir.Methods.Add(BackupDir.MethodEnum.ArchiveBit_Keep)
         End If
         If Me.chkMethod_Archive_Reset.Checked Then
-            bdrDir.Methods.Add(BackupDir.MethodEnum.Archive_Reset)
+            bdrDir.Methods.Add(BackupDir.MethodEnum.ArchiveBit_Reset)
         End If
         If Me.chkMethod_Date_Different.Checked Then
-            bdrDir.Methods.Add(BackupDir.MethodEnum.Date_Different)
+            bdrDir.Methods.Add(BackupDir.MethodEnum.Date_NotEqual)
         End If
         If Me.chkMethod_Date_Newer.Checked Then
             bdrDir.Methods.Add(BackupDir.MethodEnum.Date_Newer)
         End If
         If Me.chkMethod_Size.Checked Then
-            bdrDir.Methods.Add(BackupDir.MethodEnum.Size_Different)
+            bdrDir.Methods.Add(BackupDir.MethodEnum.Size_NotEqual)
         End If
 
         bdrDir.Include.Clear()

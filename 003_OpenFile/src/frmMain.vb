@@ -1,4 +1,4 @@
-Imports MiniBackup.JaldetorIO
+Imports Delimon.Win32.IO
 Public Class frmMain
 
     Private _prcProcess As Process

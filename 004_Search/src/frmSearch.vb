@@ -1,5 +1,5 @@
 Imports MiniBackup
-Imports MiniBackup.JaldetorIO
+Imports Delimon.Win32.IO
 
 Public Class frmSearch
     Private Const SEARCH_MAX As Integer = 500

@@ -58,8 +58,8 @@ Public Class frmTextPreview
         Catch ex As Exception
             eEncoding = Encoding.Default
         End Try
-        If If(_strFile, "").Length > 0 AndAlso MiniBackup.SponkIO.File.Exists(_strFile) Then
-            Dim fsStream As MiniBackup.SponkIO.FileStream = MiniBackup.SponkIO.File.OpenRead(_strFile)
+        If If(_strFile, "").Length > 0 AndAlso Delimon.Win32.IO.File.Exists(_strFile) Then
+            Dim fsStream As Delimon.Win32.IO.FileStream = Delimon.Win32.IO.File.OpenRead(_strFile)
             Dim srStreamReader As StreamReader = New StreamReader(fsStream, eEncoding, True)
             Dim sbText As New StringBuilder()
             Dim intStartLine As Integer = 0

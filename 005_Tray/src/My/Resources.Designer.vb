@@ -1,0 +1,53 @@
+'------------------------------------------------------------------------------
+' My.Resources of Tray: the entries of My/Resources.resx.
+'------------------------------------------------------------------------------
+
+Namespace My.Resources
+
+    <Global.Microsoft.VisualBasic.HideModuleName()>
+    Friend Module Resources
+
+        Private _rmnResourceManager As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If _rmnResourceManager Is Nothing Then
+                    _rmnResourceManager = New Global.System.Resources.ResourceManager("Tray.Resources", GetType(Resources).Assembly)
+                End If
+                Return _rmnResourceManager
+            End Get
+        End Property
+
+        Friend ReadOnly Property HDD() As Global.System.Drawing.Icon
+            Get
+                Return CType(ResourceManager.GetObject("HDD"), Global.System.Drawing.Icon)
+            End Get
+        End Property
+
+        Friend ReadOnly Property HDD_Backup() As Global.System.Drawing.Icon
+            Get
+                Return CType(ResourceManager.GetObject("HDD_Backup"), Global.System.Drawing.Icon)
+            End Get
+        End Property
+
+        Friend ReadOnly Property HDD_Error() As Global.System.Drawing.Icon
+            Get
+                Return CType(ResourceManager.GetObject("HDD_Error"), Global.System.Drawing.Icon)
+            End Get
+        End Property
+
+        Friend ReadOnly Property HDD_Backup_48() As Global.System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("HDD_Backup_48"), Global.System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend ReadOnly Property HDD_Error_48() As Global.System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("HDD_Error_48"), Global.System.Drawing.Bitmap)
+            End Get
+        End Property
+
+    End Module
+
+End Namespace
