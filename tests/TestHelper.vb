@@ -41,6 +41,18 @@ Public Module TestHelper
     End Function
 
     ''' <summary>
+    ''' A 3 MB source file, so that a copy takes several 1 MB reads.
+    ''' </summary>
+    Public Function WriteBigFile(strTemp As String) As Byte()
+        Dim bytData(3 * 1024 * 1024 - 1) As Byte
+        For intByte As Integer = 0 To bytData.Length - 1
+            bytData(intByte) = CByte(intByte Mod 7)
+        Next
+        File.WriteAllBytes(Path.Combine(strTemp, "src", "groß.dat"), bytData)
+        Return bytData
+    End Function
+
+    ''' <summary>
     ''' Runs MiniBackup.exe with mono from the program folder and returns standard output.
     ''' </summary>
     Public Function RunMiniBackup(strArgs As String, Optional ByRef strStdErr As String = Nothing) As String

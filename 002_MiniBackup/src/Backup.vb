@@ -135,6 +135,8 @@ Public Class Backup
         ' running.
         ProcessStatus(staStatus)
 
+        RaiseEvent DirsLoaded(lstDirectories)
+
         If lstDirectories.Count > 0 Then
 
             Dim strTargetRoot As String = Common.GetTargetRoot(staStatus)

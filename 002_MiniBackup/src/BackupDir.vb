@@ -47,7 +47,7 @@ Public Class BackupDir
     ''' This matches the end of a full path: a separator followed by either a month folder or a
     ''' week folder.
     ''' </summary>
-    Private Const PATTERN_HISTORY As String = "\\((\d{4}-\d{2})|(\d{4} - KW \d+))$"
+    Private Const PATTERN_HISTORY As String = "[\\/]((\d{4}-\d{2})|(\d{4} - KW \d+))$"
     ''' <summary>
     ''' Minute precision means two runs in the same minute share one set folder.
     ''' </summary>
@@ -487,7 +487,7 @@ Public Class BackupDir
                         ' The archive folder holds sets that are no longer needed, and they
                         ' must not count as current backups.
                         If Not strDir.EndsWith(BackupDir.UNUSED_INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase) Then
-                            lstFiles = JaldetorIO.Directory.GetFiles(strDir, "*", Delimon.Win32.IO.SearchOption.TopDirectoryOnly, Nothing, False)
+                            lstFiles = JaldetorIO.Directory.GetFiles(strDir, "*", Delimon.Win32.IO.SearchOption.AllDirectories, Nothing, False)
                             For Each strFullFile As String In lstFiles
                                 strRelativeDir = strFullFile.Substring(strDir.Length)
                                 ' Keys are lower-case relative paths with a leading separator,
