@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 
 ' One backup target at a time: backupdir.dat next to the programs is shared by all tests.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -68,4 +69,94 @@ Public Module TestHelper
         End Using
     End Function
 
+    ''' <summary>
+    ''' Running processes whose command line holds strCommand.
+    ''' </summary>
+    Public Function FindProcesses(strCommand As String) As List(Of Process)
+        Dim lstFound As New List(Of Process)
+        For Each strProc As String In Directory.GetDirectories("/proc")
+            Dim intId As Integer
+            If Integer.TryParse(Path.GetFileName(strProc), intId) AndAlso intId <> Process.GetCurrentProcess().Id Then
+                Try
+                    If File.ReadAllText(Path.Combine(strProc, "cmdline")).Contains(strCommand) Then lstFound.Add(Process.GetProcessById(intId))
+                Catch ex As Exception
+                End Try
+            End If
+        Next
+        Return lstFound
+    End Function
+
+    ''' <summary>
+    ''' Pumps the window messages until fnDone is true, at most intSeconds long.
+    ''' </summary>
+    Public Sub WaitFor(fnDone As Func(Of Boolean), Optional intSeconds As Integer = 30)
+        Dim datEnd As Date = Now.AddSeconds(intSeconds)
+        Do Until fnDone() OrElse Now > datEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.True(fnDone(), "Zeitüberschreitung")
+    End Sub
+
+    ''' <summary>
+    ''' The folder dialog of a form, set to return strPath when DialogAnswers confirms it.
+    ''' </summary>
+    Public Function FolderDialog(frmForm As Form, strPath As String) As FolderBrowserDialog
+        Dim fbdDialog As FolderBrowserDialog = CType(frmForm.GetType().GetProperty("fbdBrowse", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmForm), FolderBrowserDialog)
+        fbdDialog.SelectedPath = strPath
+        Return fbdDialog
+    End Function
+
 End Module
+
+''' <summary>
+''' Answers the modal dialogs that the code under test opens, in the given order: a text clicks that
+''' button of the next message box (on whatever thread it runs), a FolderBrowserDialog is confirmed.
+''' Messages holds the texts of the message boxes answered.
+''' </summary>
+Public Class DialogAnswers
+    Implements IDisposable
+
+    Private ReadOnly _tmrTimer As New Timer With {.Interval = 100}
+    Private ReadOnly _queAnswers As Queue(Of Object)
+    Public ReadOnly Property Messages As New List(Of String)
+
+    Public Sub New(ParamArray objAnswers() As Object)
+        _queAnswers = New Queue(Of Object)(objAnswers)
+        AddHandler _tmrTimer.Tick, AddressOf Answer
+        _tmrTimer.Start()
+    End Sub
+
+    Public ReadOnly Property Done As Boolean
+        Get
+            Return _queAnswers.Count = 0
+        End Get
+    End Property
+
+    Private Sub Answer(sender As Object, e As EventArgs)
+        If _queAnswers.Count = 0 Then Return
+        If TypeOf _queAnswers.Peek() Is FolderBrowserDialog Then
+            Dim btnOK As Button = CType(GetType(FolderBrowserDialog).GetField("okButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_queAnswers.Peek()), Button)
+            If btnOK.Visible Then
+                _queAnswers.Dequeue()
+                btnOK.PerformClick()
+            End If
+            Return
+        End If
+        For Each frmOpen As Form In Application.OpenForms
+            Dim fldText As FieldInfo = frmOpen.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim btnAnswer As Button = frmOpen.Controls.OfType(Of Button).FirstOrDefault(Function(btnItem) btnItem.Text = CStr(_queAnswers.Peek()))
+            If fldText IsNot Nothing AndAlso btnAnswer IsNot Nothing AndAlso frmOpen.Visible Then
+                Messages.Add(CStr(fldText.GetValue(frmOpen)))
+                _queAnswers.Dequeue()
+                frmOpen.BeginInvoke(New Action(AddressOf btnAnswer.PerformClick))
+                Return
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _tmrTimer.Dispose()
+    End Sub
+
+End Class

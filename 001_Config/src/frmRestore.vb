@@ -308,7 +308,11 @@ Write:
         btnRestore.Text = "Wiederherstellung starten"
         ShowCurrentFile("")
         Delimon.Win32.IO.File.WriteAllLines(strFileName, lstFailed.ToArray, System.Text.Encoding.UTF8)
-        If lstFailed.Count > 0 Then Process.Start(strFileName)
+        ' Where no program can be started for a text file (Mono), the log stays in strFileName.
+        Try
+            If lstFailed.Count > 0 Then Process.Start(strFileName)
+        Catch ex As Exception
+        End Try
     End Sub
 #End Region
 #Region "Select"

@@ -451,7 +451,10 @@ Public Class frmSettings
                                     Dim strItemName As String = Path.GetFileName(strOldFile)
                                     Dim strNewFile As String = Path.Combine(strNewPath, strItemName)
 
-                                    Directory.Move(strOldFile, strNewFile)
+                                    ' The new target already holds the merged config.dat written above.
+                                    If Not strNewFile.Equals(GetConfigFile(strNewPath)) Then
+                                        Directory.Move(strOldFile, strNewFile)
+                                    End If
                                 Next
 
                                 MsgBox("Die Sicherungen wurden verschoben.", MsgBoxStyle.Information, "Sicherungsverzeichnis geändert")
@@ -495,7 +498,7 @@ Public Class frmSettings
 
         ' The search tool is expected next to this executable. If it is absent, the click does
         ' nothing.
-        strSearchPath = Path.Combine(My.Application.Info.DirectoryPath, "search.exe")
+        strSearchPath = Path.Combine(My.Application.Info.DirectoryPath, "Search.exe")
         If File.Exists(strSearchPath) Then
             Process.Start(strSearchPath)
         End If

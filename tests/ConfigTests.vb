@@ -1,0 +1,264 @@
+Imports System.IO
+Imports Config
+
+''' <summary>
+''' Config.exe: the settings window and the restore window.
+''' </summary>
+Public Class ConfigTests
+
+#Region " Settings "
+
+    <Fact>
+    Public Sub Settings_ListsFoldersAndShowsOptionsAndTarget()
+        Dim strTemp As String = NewTemp()
+        Dim strSource As String = Path.Combine(strTemp, "src")
+        WriteConfig(strTemp, "rx" & vbTab & strSource & vbTab & "Eins", "W" & vbTab & Path.Combine(strTemp, "zwei"))
+
+        Using frmSettings As New frmSettings
+            frmSettings.Show()
+
+            Assert.Equal({"Eins", strSource}, frmSettings.lvwDirs.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(lsiItem) lsiItem.Text))
+            Assert.Equal(Path.Combine(strTemp, "target"), frmSettings.lblBackupTarget.Text)
+            Assert.Equal("Eins (" & strSource & ")", frmSettings.gpbSelected.Text)
+            Assert.True(frmSettings.chkRecursive.Checked AndAlso frmSettings.chkMarkDeleted.Checked)
+            Assert.False(frmSettings.chkIncremental.Checked)
+
+            frmSettings.lvwDirs.Items(1).Selected = True
+
+            Assert.False(frmSettings.chkRecursive.Checked)
+            Assert.Equal(Path.Combine(strTemp, "zwei"), frmSettings.gpbSelected.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Settings_AddFolderSetOptionsAndListsThenSave()
+        Dim strTemp As String = NewTemp()
+        Dim strNew As String = Path.Combine(strTemp, "neu")
+        Directory.CreateDirectory(strNew)
+        WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Eins")
+
+        Using frmSettings As New frmSettings
+            frmSettings.Show()
+            Using New DialogAnswers(FolderDialog(frmSettings, strNew))
+                frmSettings.btnDirs_Add.PerformClick()
+            End Using
+
+            ' A new folder starts with the defaults of FindDir.
+            Assert.Equal(strNew, frmSettings.gpbSelected.Text)
+            Assert.True(frmSettings.chkRecursive.Checked AndAlso frmSettings.chkIncremental.Checked AndAlso frmSettings.chkMarkDeleted.Checked AndAlso
+                        frmSettings.chkMD5.Checked AndAlso frmSettings.chkBZip2.Checked AndAlso frmSettings.chkMethod_Date_Different.Checked)
+            Assert.False(frmSettings.chkMethod_Size.Checked)
+            frmSettings.txtAlias.Text = "Neu"
+            frmSettings.chkGZip.Checked = True
+            frmSettings.chkHistory_Week.Checked = True
+            frmSettings.txtInclude.Text = ".txt" & vbCrLf & "|.doc" & vbTab
+            ' The trailing line break is kept as an empty entry.
+            frmSettings.txtIgnore.Text = "temp" & vbCrLf & "cache" & vbCrLf
+            Assert.Equal("Nur bestimmte Dateien werden gesichert.", frmSettings.lblInclude_Hint.Text)
+
+            frmSettings.btnSave.PerformClick()
+        End Using
+
+        Assert.Equal("rhizx5D" & vbTab & strNew & vbTab & "Neu" & vbTab & ".txt|.doc" & vbTab & "temp|cache|",
+                     File.ReadAllLines(Path.Combine(strTemp, "target", "config.dat"))(1))
+    End Sub
+
+    <Fact>
+    Public Sub Settings_PairedBoxesExcludeEachOther()
+        Dim strTemp As String = NewTemp()
+        WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src"))
+
+        Using frmSettings As New frmSettings
+            frmSettings.Show()
+            For Each chkPair As CheckBox() In New CheckBox()() {
+                New CheckBox() {frmSettings.chkHistory_Week, frmSettings.chkHistory_Month},
+                New CheckBox() {frmSettings.chkGZip, frmSettings.chkBZip2},
+                New CheckBox() {frmSettings.chkMethod_Archive_Keep, frmSettings.chkMethod_Archive_Reset},
+                New CheckBox() {frmSettings.chkMethod_Date_Newer, frmSettings.chkMethod_Date_Different},
+                New CheckBox() {frmSettings.chkMethod_Size, frmSettings.chkGZip},
+                New CheckBox() {frmSettings.chkBZip2, frmSettings.chkMethod_Size}}
+                chkPair(0).Checked = True
+                chkPair(1).Checked = True
+                Assert.False(chkPair(0).Checked, chkPair(0).Name & " / " & chkPair(1).Name)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Settings_LocksOptionsOnceABackupExists()
+        Dim strTemp As String = NewTemp()
+        WriteFile(strTemp, Path.Combine("src", "a.txt"), "A")
+        Directory.CreateDirectory(Path.Combine(strTemp, "leer"))
+        WriteConfig(strTemp, "rz5" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Gesichert", "rz5" & vbTab & Path.Combine(strTemp, "leer") & vbTab & "Neu")
+        Call New Backup().Start()
+
+        Using frmSettings As New frmSettings
+            frmSettings.Show()
+            Dim ctlLocked() As Control = {frmSettings.txtAlias, frmSettings.chkGZip, frmSettings.chkBZip2, frmSettings.chkMD5, frmSettings.chkIncremental, frmSettings.chkMethod_Size}
+
+            Assert.All(ctlLocked, Sub(ctlItem) Assert.False(ctlItem.Enabled, ctlItem.Name))
+            Assert.True(frmSettings.chkRecursive.Enabled)
+            frmSettings.lvwDirs.Items(1).Selected = True
+            Assert.All(ctlLocked, Sub(ctlItem) Assert.True(ctlItem.Enabled, ctlItem.Name))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Settings_RemoveFolderKeepsItsBackups()
+        Dim strTemp As String = NewTemp()
+        WriteFile(strTemp, Path.Combine("src", "a.txt"), "A")
+        WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Eins", "r" & vbTab & Path.Combine(strTemp, "zwei") & vbTab & "Zwei")
+        Call New Backup().Start()
+
+        Using frmSettings As New frmSettings, dlgAnswers As New DialogAnswers("Yes")
+            frmSettings.Show()
+            frmSettings.btnDirs_Remove.PerformClick()
+
+            Assert.Equal(1, frmSettings.lvwDirs.Items.Count)
+        End Using
+
+        Assert.Equal({"rDs" & vbTab & Path.Combine(strTemp, "zwei") & vbTab & "Zwei" & vbTab & vbTab}, File.ReadAllLines(Path.Combine(strTemp, "target", "config.dat")))
+        Assert.True(File.Exists(Path.Combine(strTemp, "target", "Eins", "a.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub Settings_ChangeTargetKeepsListAndMovesBackups()
+        Dim strTemp As String = NewTemp()
+        Dim strNew As String = Path.Combine(strTemp, "neu")
+        Directory.CreateDirectory(strNew)
+        WriteFile(strTemp, Path.Combine("src", "a.txt"), "A")
+        WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Eins")
+        Call New Backup().Start()
+
+        Using frmSettings As New frmSettings
+            frmSettings.Show()
+            Using dlgAnswers As New DialogAnswers(FolderDialog(frmSettings, strNew), "Yes", "OK")
+                frmSettings.btnBackupTarget.PerformClick()
+
+                Assert.Equal("Die Sicherungen wurden verschoben.", dlgAnswers.Messages.Last())
+            End Using
+            Assert.Equal(strNew, frmSettings.lblBackupTarget.Text)
+        End Using
+
+        Assert.Equal(strNew, File.ReadAllText(Path.Combine(ProgramDir, "backupdir.dat")).Trim(ChrW(&HFEFF)))
+        Assert.StartsWith("rDs" & vbTab & Path.Combine(strTemp, "src"), File.ReadAllLines(Path.Combine(strNew, "config.dat")).Single())
+        Assert.True(File.Exists(Path.Combine(strNew, "Eins", "a.txt")))
+        Assert.False(Directory.Exists(Path.Combine(strTemp, "target", "Eins")))
+    End Sub
+
+    <Fact>
+    Public Sub Settings_SearchButtonStartsSearch()
+        Dim strTemp As String = NewTemp()
+        WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src"))
+
+        Using frmSettings As New frmSettings
+            frmSettings.Show()
+            frmSettings.btnSearch.PerformClick()
+        End Using
+
+        Dim lstSearch As List(Of Process) = Nothing
+        WaitFor(Function()
+                    lstSearch = FindProcesses(Path.Combine(ProgramDir, "Search.exe"))
+                    Return lstSearch.Count > 0
+                End Function)
+        lstSearch.ForEach(Sub(prcSearch) prcSearch.Kill())
+    End Sub
+
+#End Region
+
+#Region " Restore "
+
+    ''' <summary>
+    ''' A full backup of a.txt and sub/b.txt, then an incremental set with a new a.txt and b.txt
+    ''' marked deleted; returns the folder as config.dat holds it.
+    ''' </summary>
+    Private Shared Function BackupWithIncrementalSet(strTemp As String) As BackupDir
+        Dim strLine As String = "rix5z" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Quelle"
+        File.SetLastWriteTime(WriteFile(strTemp, Path.Combine("src", "a.txt"), "alt"), New Date(2020, 1, 1))
+        WriteFile(strTemp, Path.Combine("src", "sub", "b.txt"), "B")
+        WriteConfig(strTemp, strLine)
+        Call New Backup().Start()
+        WriteFile(strTemp, Path.Combine("src", "a.txt"), "neu")
+        File.Delete(Path.Combine(strTemp, "src", "sub", "b.txt"))
+        Call New Backup().Start()
+        Return New BackupDir(strLine)
+    End Function
+
+    ''' <summary>
+    ''' Clicks the restore button with the given points and target, answers the closing message
+    ''' and returns its text once the restore has finished.
+    ''' </summary>
+    Private Shared Function RunRestore(frmRestore As frmRestore, strTarget As String, intIncremental As Integer, Optional boolDeleted As Boolean = False) As String
+        frmRestore.lstVersion.SelectedIndex = 0
+        frmRestore.lstIncrementalPoints.SelectedIndex = intIncremental
+        frmRestore.txtRestoreDir.Text = strTarget
+        frmRestore.chkRestoreDeleted.Checked = boolDeleted
+        Using dlgAnswers As New DialogAnswers("OK")
+            frmRestore.btnRestore.PerformClick()
+            WaitFor(Function() dlgAnswers.Done AndAlso frmRestore.btnRestore.Text = "Wiederherstellung starten")
+            Return dlgAnswers.Messages.Single()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Restore_FullBackupPlusIncrementalPoints()
+        Dim strTemp As String = NewTemp()
+        Dim strTarget As String = Path.Combine(strTemp, "ziel")
+        Dim strTargetDeleted As String = Path.Combine(strTemp, "ziel2")
+        Directory.CreateDirectory(strTarget)
+        Directory.CreateDirectory(strTargetDeleted)
+        Dim bdrDir As BackupDir = BackupWithIncrementalSet(strTemp)
+
+        Using frmRestore As New frmRestore(bdrDir)
+            frmRestore.Show()
+            frmRestore.lstVersion.SelectedIndex = 0
+
+            Assert.Equal({"Letzte Vollsicherung"}, frmRestore.lstVersion.Items.Cast(Of String))
+            Assert.Equal(1, frmRestore.lstIncrementalPoints.Items.Count)
+            Assert.StartsWith("Die Sicherung wurde erfolgreich wiederhergestellt.", RunRestore(frmRestore, strTarget, 0))
+            RunRestore(frmRestore, strTargetDeleted, 0, True)
+        End Using
+
+        Assert.Equal("neu", File.ReadAllText(Path.Combine(strTarget, "a.txt")))
+        Assert.False(File.Exists(Path.Combine(strTarget, "sub", "b.txt")))
+        Assert.Equal("B", File.ReadAllText(Path.Combine(strTargetDeleted, "sub", "b.txt")))
+        Assert.Equal(0, New FileInfo(Path.Combine(ProgramDir, "wiederherstellungsfehler.txt")).Length - 3)
+    End Sub
+
+    <Fact>
+    Public Sub Restore_RefusesTargetsReportsChecksumsAndCancels()
+        Dim strTemp As String = NewTemp()
+        Dim strTarget As String = Path.Combine(strTemp, "ziel")
+        Dim bdrDir As BackupDir = BackupWithIncrementalSet(strTemp)
+        Dim strSets As String = Path.Combine(strTemp, "target", "Quelle", ".Inkrementelle Sicherungen")
+        Dim strHashes As String = Path.Combine(strTemp, "target", "Quelle", ".Priterex_MiniBackup_Prüfsummen.dat")
+        ' An older set before the one of the second run, so that the restore waits between two sets.
+        WriteFile(strSets, Path.Combine("2000-01-01, 00-00", "früher.txt"), "F")
+        File.WriteAllLines(strHashes, File.ReadAllLines(strHashes).Select(Function(strLine) If(strLine.EndsWith(" a.txt.gz"), New String("0"c, 32) & " a.txt.gz", strLine)))
+
+        Using frmRestore As New frmRestore(bdrDir)
+            frmRestore.Show()
+
+            Assert.StartsWith("Bitte geben Sie ein gültiges Zielverzeichnis an.", RunRestore(frmRestore, strTarget, -1))
+            Directory.CreateDirectory(strTarget)
+            Assert.StartsWith("Beim Wiederherstellen gab es Fehler", RunRestore(frmRestore, strTarget, -1))
+            Assert.Contains("Falsche Prüfsumme: " & Path.Combine(strTemp, "target", "Quelle", "a.txt.gz"), File.ReadAllText(Path.Combine(ProgramDir, "wiederherstellungsfehler.txt")))
+            Assert.StartsWith("Zur Sicherheit wird nur in ein leeres Verzeichnis wiederhergestellt", RunRestore(frmRestore, strTarget, -1))
+
+            Directory.Delete(strTarget, True)
+            Directory.CreateDirectory(strTarget)
+            frmRestore.lstVersion.SelectedIndex = 0
+            frmRestore.lstIncrementalPoints.SelectedIndex = 1
+            Using dlgAnswers As New DialogAnswers("OK")
+                frmRestore.btnRestore.PerformClick()
+                WaitFor(Function() File.Exists(Path.Combine(strTarget, "früher.txt")))
+                frmRestore.btnRestore.PerformClick()
+                WaitFor(Function() dlgAnswers.Done)
+                Assert.Equal("Die Wiederherstellung wurde abgebrochen.", dlgAnswers.Messages.Single())
+            End Using
+        End Using
+    End Sub
+
+#End Region
+
+End Class
