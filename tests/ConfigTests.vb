@@ -169,22 +169,6 @@ Public Class ConfigTests
 #Region " Restore "
 
     ''' <summary>
-    ''' A full backup of a.txt and sub/b.txt, then an incremental set with a new a.txt and b.txt
-    ''' marked deleted; returns the folder as config.dat holds it.
-    ''' </summary>
-    Private Shared Function BackupWithIncrementalSet(strTemp As String) As BackupDir
-        Dim strLine As String = "rix5z" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Quelle"
-        File.SetLastWriteTime(WriteFile(strTemp, Path.Combine("src", "a.txt"), "alt"), New Date(2020, 1, 1))
-        WriteFile(strTemp, Path.Combine("src", "sub", "b.txt"), "B")
-        WriteConfig(strTemp, strLine)
-        Call New Backup().Start()
-        WriteFile(strTemp, Path.Combine("src", "a.txt"), "neu")
-        File.Delete(Path.Combine(strTemp, "src", "sub", "b.txt"))
-        Call New Backup().Start()
-        Return New BackupDir(strLine)
-    End Function
-
-    ''' <summary>
     ''' Clicks the restore button with the given points and target, answers the closing message
     ''' and returns its text once the restore has finished.
     ''' </summary>

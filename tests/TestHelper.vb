@@ -54,6 +54,22 @@ Public Module TestHelper
     End Function
 
     ''' <summary>
+    ''' A full backup of a.txt and sub/b.txt, then an incremental set with a new a.txt and b.txt
+    ''' marked deleted; returns the folder as config.dat holds it.
+    ''' </summary>
+    Public Function BackupWithIncrementalSet(strTemp As String) As BackupDir
+        Dim strLine As String = "rix5z" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Quelle"
+        File.SetLastWriteTime(WriteFile(strTemp, Path.Combine("src", "a.txt"), "alt"), New Date(2020, 1, 1))
+        WriteFile(strTemp, Path.Combine("src", "sub", "b.txt"), "B")
+        WriteConfig(strTemp, strLine)
+        Call New Backup().Start()
+        WriteFile(strTemp, Path.Combine("src", "a.txt"), "neu")
+        File.Delete(Path.Combine(strTemp, "src", "sub", "b.txt"))
+        Call New Backup().Start()
+        Return New BackupDir(strLine)
+    End Function
+
+    ''' <summary>
     ''' Runs MiniBackup.exe with mono from the program folder and returns standard output.
     ''' </summary>
     Public Function RunMiniBackup(strArgs As String, Optional ByRef strStdErr As String = Nothing) As String
@@ -111,8 +127,9 @@ End Module
 
 ''' <summary>
 ''' Answers the modal dialogs that the code under test opens, in the given order: a text clicks that
-''' button of the next message box (on whatever thread it runs), a FolderBrowserDialog is confirmed.
-''' Messages holds the texts of the message boxes answered.
+''' button of the next message box (on whatever thread it runs), a FolderBrowserDialog is confirmed,
+''' a file dialog with a path (Tuple) gets that path, and a form for which a Func returns True is
+''' closed. Messages holds the texts of the message boxes answered.
 ''' </summary>
 Public Class DialogAnswers
     Implements IDisposable
@@ -134,7 +151,28 @@ Public Class DialogAnswers
     End Property
 
     Private Sub Answer(sender As Object, e As EventArgs)
-        If _queAnswers.Count = 0 Then Return
+        ' A message box nobody expected is closed with its first button, so a test fails instead of hanging.
+        If _queAnswers.Count = 0 Then _queAnswers.Enqueue("*")
+        If TypeOf _queAnswers.Peek() Is Tuple(Of FileDialog, String) Then
+            Dim tplFile As Tuple(Of FileDialog, String) = CType(_queAnswers.Peek(), Tuple(Of FileDialog, String))
+            Dim btnOpen As Button = CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(tplFile.Item1), Button)
+            If btnOpen.Visible Then
+                _queAnswers.Dequeue()
+                CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(tplFile.Item1), ComboBox).Text = tplFile.Item2
+                btnOpen.PerformClick()
+            End If
+            Return
+        End If
+        If TypeOf _queAnswers.Peek() Is Func(Of Form, Boolean) Then
+            For Each frmOpen As Form In Application.OpenForms
+                If frmOpen.Visible AndAlso CType(_queAnswers.Peek(), Func(Of Form, Boolean))(frmOpen) Then
+                    _queAnswers.Dequeue()
+                    frmOpen.BeginInvoke(New Action(AddressOf frmOpen.Close))
+                    Return
+                End If
+            Next
+            Return
+        End If
         If TypeOf _queAnswers.Peek() Is FolderBrowserDialog Then
             Dim btnOK As Button = CType(GetType(FolderBrowserDialog).GetField("okButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_queAnswers.Peek()), Button)
             If btnOK.Visible Then
@@ -145,7 +183,7 @@ Public Class DialogAnswers
         End If
         For Each frmOpen As Form In Application.OpenForms
             Dim fldText As FieldInfo = frmOpen.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Dim btnAnswer As Button = frmOpen.Controls.OfType(Of Button).FirstOrDefault(Function(btnItem) btnItem.Text = CStr(_queAnswers.Peek()))
+            Dim btnAnswer As Button = frmOpen.Controls.OfType(Of Button).FirstOrDefault(Function(btnItem) btnItem.Text = CStr(_queAnswers.Peek()) OrElse CStr(_queAnswers.Peek()) = "*")
             If fldText IsNot Nothing AndAlso btnAnswer IsNot Nothing AndAlso frmOpen.Visible Then
                 Messages.Add(CStr(fldText.GetValue(frmOpen)))
                 _queAnswers.Dequeue()
@@ -153,6 +191,7 @@ Public Class DialogAnswers
                 Return
             End If
         Next
+        If CStr(_queAnswers.Peek()) = "*" Then _queAnswers.Dequeue()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -836,7 +836,7 @@ Public Class BackupDir
                 For Each strFile In arrFiles
                     ' The search runs on the original path rebuilt under strOriginalRoot, not
                     ' on the backup path, ignoring case.
-                    If JaldetorIO.Path.Combine(strOriginalDir, JaldetorIO.Path.GetFileName(strFile)).IndexOf(strSearch, StringComparison.OrdinalIgnoreCase) > -1 AndAlso Not strFile.EndsWith(BackupDir.HASH_FILE_NAME, StringComparison.OrdinalIgnoreCase) Then
+                    If lstFound.Count < intMax AndAlso JaldetorIO.Path.Combine(strOriginalDir, JaldetorIO.Path.GetFileName(strFile)).IndexOf(strSearch, StringComparison.OrdinalIgnoreCase) > -1 AndAlso Not strFile.EndsWith(BackupDir.HASH_FILE_NAME, StringComparison.OrdinalIgnoreCase) Then
                         lstFound.Add(strFile)
                         If lstFound.Count >= intMax Then
                             Exit For

@@ -742,7 +742,7 @@ Public Class Common
                                     ElseIf bdr.GZip AndAlso JaldetorIO.File.Exists(strCheckFile + ".gz") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".gz"}
                                     ElseIf JaldetorIO.File.Exists(strCheckFile + ".Im_Quellverzeichnis_gelöscht") AndAlso Not IsDeletedMarker(strCheckFile + ".Im_Quellverzeichnis_gelöscht") Then
-                                        fi = New FileBackup() With {.Path = strCheckFile}
+                                        fi = New FileBackup() With {.Path = strCheckFile + ".Im_Quellverzeichnis_gelöscht"}
                                     ElseIf bdr.BZip2 AndAlso JaldetorIO.File.Exists(strCheckFile + ".bz2.Im_Quellverzeichnis_gelöscht") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".bz2.Im_Quellverzeichnis_gelöscht"}
                                     ElseIf bdr.GZip AndAlso JaldetorIO.File.Exists(strCheckFile + ".gz.Im_Quellverzeichnis_gelöscht") Then

@@ -18,12 +18,12 @@ Public Class frmSearch
 
         ' The form is shown before the search starts, so the window is visible while results load.
         Me.Show()
-        ' A path beginning with a drive colon or "\\" and rooted is searched as one exact file;
+        ' A path beginning with a drive colon, "\\" or "/" and rooted is searched as one exact file;
         ' any other argument becomes a term search. The length check keeps strTest(1) in range.
         If strFile IsNot Nothing AndAlso strFile.Length > 3 AndAlso strFile.IndexOfAny(IO.Path.GetInvalidPathChars) = -1 Then
             Dim strTest As String = strFile
             Dim boolPart As Boolean
-            If strTest(1) = ":" OrElse strTest.StartsWith("\\") Then
+            If strTest(1) = ":" OrElse strTest.StartsWith("\\") OrElse strTest.StartsWith("/") Then
                 boolPart = Not IO.Path.IsPathRooted(strTest)
             Else
                 boolPart = True
@@ -224,10 +224,11 @@ Public Class frmSearch
                 strReadPath = strReadPath.Substring(0, strReadPath.Length - ".Im_Quellverzeichnis_gelöscht".Length)
             End If
             ' Decompress only when the compression suffix was added by the backup. Original
-            ' "x.log" stored as "x.log.bz2" is unpacked; an original "x.bz2" is copied as stored.
-            If strReadPath.EndsWith(".bz2", StringComparison.OrdinalIgnoreCase) AndAlso Not strOriginalPath.EndsWith(".bz2", StringComparison.OrdinalIgnoreCase) Then
+            ' "x.log" stored as "x.log.bz2" is unpacked, and so is "x.bz2" stored as "x.bz2.bz2";
+            ' an original "x.bz2" stored without compression is copied as stored.
+            If strReadPath.EndsWith(Path.GetFileName(strOriginalPath) & ".bz2", StringComparison.OrdinalIgnoreCase) Then
                 isInput = New ICSharpCode.SharpZipLib.BZip2.BZip2InputStream(isInput)
-            ElseIf strReadPath.EndsWith(".gz", StringComparison.OrdinalIgnoreCase) AndAlso Not strOriginalPath.EndsWith(".gz", StringComparison.OrdinalIgnoreCase) Then
+            ElseIf strReadPath.EndsWith(Path.GetFileName(strOriginalPath) & ".gz", StringComparison.OrdinalIgnoreCase) Then
                 isInput = New ICSharpCode.SharpZipLib.GZip.GZipInputStream(isInput)
             End If
             Do

@@ -70,12 +70,12 @@ Public Class frmTextPreview
             Do While Not srStreamReader.EndOfStream
                 Dim strLine As String = srStreamReader.ReadLine()
                 intLine += 1
-                ' intLine is counted from 1, and every line from the scrollbar position on is kept
+                ' intLine is counted from 1, and every line after the scrollbar position is kept
                 ' until a page of MAX_LINES lines is full.
-                If intLine >= intStartLine AndAlso intLoadedLines < MAX_LINES Then
+                If intLine > intStartLine AndAlso intLoadedLines < MAX_LINES Then
                     sbText.AppendLine(strLine)
                     intLoadedLines += 1
-                ElseIf intLine >= intStartLine AndAlso _intLines > 0 Then
+                ElseIf intLine > intStartLine AndAlso _intLines > 0 Then
                     Exit Do
                 End If
             Loop
