@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports Search
 
 ''' <summary>
@@ -190,7 +189,7 @@ Public Class SearchTests
     ''' gets the click as the menu would hand it on.
     ''' </summary>
     Private Shared Sub ClickMenu(frmSearch As frmSearch, tmiItem As ToolStripItem)
-        GetType(frmSearch).GetMethod("cmsOpen_ItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmSearch, {frmSearch.cmsOpen, New ToolStripItemClickedEventArgs(tmiItem)})
+        CallPrivate(frmSearch, "cmsOpen_ItemClicked", frmSearch.cmsOpen, New ToolStripItemClickedEventArgs(tmiItem))
     End Sub
 
     <Fact>
@@ -226,7 +225,7 @@ Public Class SearchTests
 #Region " Text preview "
 
     Private Shared Sub PressEnterInSearch(frmText As frmTextPreview)
-        GetType(frmTextPreview).GetMethod("txtSearch_KeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmText, {frmText.txtSearch, New KeyEventArgs(Keys.Enter)})
+        CallPrivate(frmText, "txtSearch_KeyUp", frmText.txtSearch, New KeyEventArgs(Keys.Enter))
     End Sub
 
     <Fact>

@@ -115,6 +115,29 @@ Public Module TestHelper
     End Sub
 
     ''' <summary>
+    ''' Calls a private method of a form, as its own events would.
+    ''' </summary>
+    Public Function CallPrivate(objTarget As Object, strMethod As String, ParamArray objArgs() As Object) As Object
+        Return objTarget.GetType().GetMethod(strMethod, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(objTarget, objArgs)
+    End Function
+
+    ''' <summary>
+    ''' Reads a private field or property of a form.
+    ''' </summary>
+    Public Function GetPrivate(objTarget As Object, strMember As String) As Object
+        Dim fldMember As FieldInfo = objTarget.GetType().GetField(strMember, BindingFlags.NonPublic Or BindingFlags.Instance)
+        If fldMember IsNot Nothing Then Return fldMember.GetValue(objTarget)
+        Return objTarget.GetType().GetProperty(strMember, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(objTarget)
+    End Function
+
+    ''' <summary>
+    ''' Sets a private field of a form.
+    ''' </summary>
+    Public Sub SetPrivate(objTarget As Object, strField As String, objValue As Object)
+        objTarget.GetType().GetField(strField, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(objTarget, objValue)
+    End Sub
+
+    ''' <summary>
     ''' The folder dialog of a form, set to return strPath when DialogAnswers confirms it.
     ''' </summary>
     Public Function FolderDialog(frmForm As Form, strPath As String) As FolderBrowserDialog

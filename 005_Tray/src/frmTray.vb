@@ -110,7 +110,8 @@ Public Class frmTray
         If Not Integer.TryParse(GetSetting("MiniBackup", "Tray", "WindowState", intWindowState.ToString), intWindowState) Then intWindowState = CInt(FormWindowState.Normal)
         ' Only 0 to 2 are valid FormWindowState values. Of these, only Minimized is restored.
         If intWindowState < 0 OrElse intWindowState > 2 Then intWindowState = CInt(FormWindowState.Normal)
-        If intWindowState = FormWindowState.Minimized Then Me.WindowState = FormWindowState.Minimized
+        ' Applied once the window is shown: Mono drops a state set on a window not yet mapped.
+        If intWindowState = FormWindowState.Minimized Then Me.BeginInvoke(Sub() Me.WindowState = FormWindowState.Minimized)
 
         'Prüfen, ob die Programme überhaupt da sind:
         If Not JaldetorIO.File.Exists(Path_MiniBackup) Then
@@ -367,7 +368,7 @@ Public Class frmTray
         'Status anlegen und dezent anzeigen:
         Dim tndStatus As TreeNode = tndParent.Nodes.Add(strMessage)
         tndStatus.NodeFont = New Font(trvStatus.Font, FontStyle.Regular)
-        tndStatus.ForeColor = Color.FromArgb(0, 40, 40, 40)
+        tndStatus.ForeColor = Color.FromArgb(40, 40, 40)
 
         'Expand:
         tndParent.Expand()
@@ -435,7 +436,7 @@ Public Class frmTray
         'Ignorierte Dateien:
         If lstSkipped IsNot Nothing AndAlso lstSkipped.Count > 0 Then
             tndSub = GetStatusNode(strNode, "Ignoriert")
-            tndSub.ForeColor = Color.FromArgb(0, 40, 40, 40)
+            tndSub.ForeColor = Color.FromArgb(40, 40, 40)
             ' The upper bound is inclusive, so at most 1,001 skipped entries are shown. Example:
             ' 5,000 skipped gives nodes 0 to 1000.
             For i As Integer = 0 To Math.Min(1000, lstSkipped.Count - 1)
