@@ -147,6 +147,48 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub Settings_AccessDeniedOffersRestartAndKeepsWindow()
+        Dim strTemp As String = NewTemp()
+        Dim strNew As String = Path.Combine(strTemp, "neu")
+        Dim strConfigFile As String = Path.Combine(strTemp, "target", "config.dat")
+        Dim strConfig As String = Path.Combine(ProgramDir, "Config.exe")
+        ' Once the window is open, a folder in place of config.dat refuses the write like a file
+        ' without rights.
+        Dim fnShow As Func(Of frmSettings) = Function()
+                                                 If Directory.Exists(strConfigFile) Then Directory.Delete(strConfigFile)
+                                                 WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Eins")
+                                                 Dim frmShown As New frmSettings
+                                                 frmShown.Show()
+                                                 File.Delete(strConfigFile)
+                                                 Directory.CreateDirectory(strConfigFile)
+                                                 Return frmShown
+                                             End Function
+        Directory.CreateDirectory(Path.Combine(strNew, "config.dat"))
+        ' Without Config.exe beside the tests the restart fails as if the elevation were declined.
+        File.Move(strConfig, strConfig & ".weg")
+        Try
+            Using frmSettings As frmSettings = fnShow(), dlgAnswers As New DialogAnswers("Yes", "OK")
+                frmSettings.btnSave.PerformClick()
+                Assert.StartsWith("Konnte keine Administratorrechte erhalten.", dlgAnswers.Messages.Last())
+                Assert.True(frmSettings.Visible)
+            End Using
+            Using frmSettings As frmSettings = fnShow(), dlgAnswers As New DialogAnswers("Yes", "No")
+                frmSettings.btnDirs_Remove.PerformClick()
+                Assert.StartsWith("Die Einstellungen konnten nicht geändert werden", dlgAnswers.Messages.Last())
+            End Using
+            Using frmSettings As frmSettings = fnShow()
+                Using dlgAnswers As New DialogAnswers(FolderDialog(frmSettings, strNew), "Yes", "OK")
+                    frmSettings.btnBackupTarget.PerformClick()
+                    Assert.StartsWith("Konnte keine Administratorrechte erhalten.", dlgAnswers.Messages.Last())
+                End Using
+                Assert.True(frmSettings.Visible)
+            End Using
+        Finally
+            File.Move(strConfig & ".weg", strConfig)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Settings_SearchButtonStartsSearch()
         Dim strTemp As String = NewTemp()
         WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src"))
@@ -241,6 +283,46 @@ Public Class ConfigTests
                 Assert.Equal("Die Wiederherstellung wurde abgebrochen.", dlgAnswers.Messages.Single())
             End Using
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Restore_LogsUnwritableFileAndCancelStopsFilesAndPoints()
+        Dim strTemp As String = NewTemp()
+        Dim strTarget As String = Path.Combine(strTemp, "ziel")
+        Dim strCancelled As String = Path.Combine(strTemp, "ziel2")
+        For intFile As Integer = 1 To 30
+            WriteFile(strTemp, Path.Combine("src", "datei" & intFile & ".txt"), "D")
+        Next
+        Dim bdrDir As BackupDir = BackupWithIncrementalSet(strTemp)
+        ' A folder where datei1.txt is to be written refuses it like a file without rights.
+        Directory.CreateDirectory(Path.Combine(strTarget, "datei1.txt"))
+        Directory.CreateDirectory(strCancelled)
+
+        Using frmRestore As New frmRestore(bdrDir)
+            frmRestore.Show()
+
+            Assert.StartsWith("Beim Wiederherstellen gab es Fehler", RunRestore(frmRestore, strTarget, -1))
+            Assert.Contains("Fehler beim Wiederherstellen von " & Path.Combine(strTemp, "target", "Quelle", "datei1.txt.gz"), File.ReadAllText(Path.Combine(ProgramDir, "wiederherstellungsfehler.txt")))
+            Assert.Equal("D", File.ReadAllText(Path.Combine(strTarget, "datei30.txt")))
+
+            ' Cancelled as the first file of the full backup is shown: no further file, and not the
+            ' incremental point.
+            Dim boolCancelled As Boolean = False
+            AddHandler frmRestore.lblRestore_Current.TextChanged, Sub()
+                                                                      If Not boolCancelled Then frmRestore.btnRestore.PerformClick()
+                                                                      boolCancelled = True
+                                                                  End Sub
+            frmRestore.lstIncrementalPoints.SelectedIndex = 0
+            frmRestore.txtRestoreDir.Text = strCancelled
+            Using dlgAnswers As New DialogAnswers("OK")
+                frmRestore.btnRestore.PerformClick()
+                WaitFor(Function() dlgAnswers.Done AndAlso frmRestore.btnRestore.Text = "Wiederherstellung starten")
+                Assert.Equal("Die Wiederherstellung wurde abgebrochen.", dlgAnswers.Messages.Single())
+            End Using
+        End Using
+
+        Assert.Single(Directory.GetFiles(strCancelled))
+        Assert.False(File.Exists(Path.Combine(strCancelled, "a.txt")) AndAlso File.ReadAllText(Path.Combine(strCancelled, "a.txt")) = "neu")
     End Sub
 
 #End Region

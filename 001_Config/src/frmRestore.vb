@@ -7,6 +7,7 @@ Public Class frmRestore
     Private _boolRestoreDeleted As Boolean = False
     Private _strSelectedPoint As String
     Private _strSelectedIncrementalPoint As String
+    Private _strRestoreDir As String
 #End Region
 #Region "Public Sub New"
     Public Sub New(ByVal bdrDir As MiniBackup.BackupDir)
@@ -48,13 +49,14 @@ Public Class frmRestore
 #Region "Begin Restore"
     Private Sub btnRestore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestore.Click
         ' The same button cancels. While the worker runs, a click only sets the flag, which is
-        ' checked between chunks and between directories.
+        ' checked between chunks, files, directories and restore points.
         If _thdRestore Is Nothing OrElse _thdRestore.IsAlive = False Then
             ' The selection is copied into fields before the thread starts, so the worker does not
             ' read these controls.
             _strSelectedPoint = If(CStr(lstVersion.SelectedItem), "")
             _strSelectedIncrementalPoint = If(CStr(lstIncrementalPoints.SelectedItem), "")
             _boolRestoreDeleted = chkRestoreDeleted.Checked
+            _strRestoreDir = txtRestoreDir.Text
             _boolCancelRestore = False
             btnRestore.Text = "Wiederherstellung abbrechen"
             _thdRestore = New Threading.Thread(AddressOf Restore)
@@ -69,7 +71,7 @@ Public Class frmRestore
 #Region "Restore"
     Private Sub Restore()
         Dim lstFailed As New List(Of String)
-        Dim strTarget As String = txtRestoreDir.Text
+        Dim strTarget As String = _strRestoreDir
         Dim boolFailed As Boolean = False
 
         ' Restores only into an existing folder for which HasFile reports False, so nothing is
@@ -93,6 +95,7 @@ Public Class frmRestore
                             ' backup, each overwriting earlier files. The loop stops after the
                             ' selected point, which is itself included.
                             For Each point As MiniBackup.BackupDir.RestorePoint In restorepoint.IncrementalPoints
+                                If _boolCancelRestore Then Exit For
                                 restoredPointName = point.Name
                                 ' And, not AndAlso, so later points are still restored after an
                                 ' earlier one has failed.
@@ -153,6 +156,7 @@ Public Class frmRestore
 
                 If boolMD5 Then dictHashes = MiniBackup.Common.GetHashes(strBackup)
                 For Each file As String In Delimon.Win32.IO.Directory.GetFiles(strBackup)
+                    If _boolCancelRestore Then Exit For
                     Dim strFileNeu As String = Delimon.Win32.IO.Path.Combine(strTarget, Delimon.Win32.IO.Path.GetFileName(file))
                     Dim strFileAlt As String = file
                     Dim fileold As New Delimon.Win32.IO.FileInfo(file)
@@ -246,27 +250,30 @@ Write:
                                 boolFailed = True
                                 lstFailed.Add("Fehler beim Wiederherstellen von " & file & ":" & vbNewLine & ex.Message)
                             End Try
-                            If fileWrite IsNot Nothing Then fileWrite.Close()
-
-                            'Eigenschaften --> Könnten auch gleich beim Write-Block gesetzt werden. Bei .Net4 gibt es aber Ntfs-Funktionen, die diese Zuweisung beim Schreiben überflüssig machen. Deshalb hier komplett
-                            fileinfo.CreationTimeUtc = fileold.CreationTimeUtc
-                            fileinfo.LastAccessTimeUtc = fileold.LastAccessTimeUtc
-                            fileinfo.LastWriteTimeUtc = fileold.LastWriteTimeUtc
-                            fileinfo.Attributes = fileold.Attributes
-
-                            'MD5
-                            If boolMD5 Then
-                                strhashcheck = Delimon.Win32.IO.Path.GetFileName(strFileNeu)
-                                fileWrite = Delimon.Win32.IO.File.OpenRead(strFileNeu)
-                                If dictHashes.ContainsKey(strhashcheck) Then
-                                    If MiniBackup.Common.ComputeMD5(fileWrite).Equals(dictHashes(strhashcheck)) = False Then
-                                        boolReadFile = False
-                                        lstFailed.Add("Falsche Prüfsumme: " & strFileNeu)
-                                    End If
-                                Else
-                                    lstFailed.Add("Die Prüfsumme wurde nicht gefunden: " & file)
-                                End If
+                            ' Only a target that could be opened gets times, attributes and the check.
+                            If fileWrite IsNot Nothing Then
                                 fileWrite.Close()
+
+                                'Eigenschaften --> Könnten auch gleich beim Write-Block gesetzt werden. Bei .Net4 gibt es aber Ntfs-Funktionen, die diese Zuweisung beim Schreiben überflüssig machen. Deshalb hier komplett
+                                fileinfo.CreationTimeUtc = fileold.CreationTimeUtc
+                                fileinfo.LastAccessTimeUtc = fileold.LastAccessTimeUtc
+                                fileinfo.LastWriteTimeUtc = fileold.LastWriteTimeUtc
+                                fileinfo.Attributes = fileold.Attributes
+
+                                'MD5
+                                If boolMD5 Then
+                                    strhashcheck = Delimon.Win32.IO.Path.GetFileName(strFileNeu)
+                                    fileWrite = Delimon.Win32.IO.File.OpenRead(strFileNeu)
+                                    If dictHashes.ContainsKey(strhashcheck) Then
+                                        If MiniBackup.Common.ComputeMD5(fileWrite).Equals(dictHashes(strhashcheck)) = False Then
+                                            boolReadFile = False
+                                            lstFailed.Add("Falsche Prüfsumme: " & strFileNeu)
+                                        End If
+                                    Else
+                                        lstFailed.Add("Die Prüfsumme wurde nicht gefunden: " & file)
+                                    End If
+                                    fileWrite.Close()
+                                End If
                             End If
                         End If
 

@@ -204,7 +204,7 @@ Public Class frmSettings
 
         ' On access denied, the user may relaunch this program elevated through "runas". The
         ' window is hidden while the elevated copy runs, and this process ends once that copy
-        ' exits.
+        ' exits. If the copy cannot be started, the window is shown again.
         Try
             SetDirectoryList(lstDirs, Nothing)
         Catch e As UnauthorizedAccessException
@@ -218,6 +218,7 @@ Public Class frmSettings
                     End
                 Catch ee As Exception
                     MsgBox("Konnte keine Administratorrechte erhalten." & vbNewLine & ee.Message, MsgBoxStyle.Critical, "Sicherungsverzeichnis ändern")
+                    Me.Visible = True
                 End Try
             End If
         End Try
@@ -262,7 +263,21 @@ Public Class frmSettings
                 ' Only the configuration entry is removed. Existing backups stay on disk.
                 lstDirs.Remove(bdrToDelete)
 
-                SetDirectoryList(lstDirs, Nothing)
+                ' Access denied gets the same offer as in SaveDir.
+                Try
+                    SetDirectoryList(lstDirs, Nothing)
+                Catch ex As UnauthorizedAccessException
+                    If MsgBox("Die Einstellungen konnten nicht geändert werden, weil der Zugriff auf die Konfigurationsdatei verweigert wurde." & vbNewLine & vbNewLine & "Soll das Programm mit Administratorrechten neu gestartet werden?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                        Me.Visible = False
+                        Try
+                            Process.Start(New ProcessStartInfo(Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe")) With {.UseShellExecute = True, .Verb = "runas"}).WaitForExit()
+                            End
+                        Catch ee As Exception
+                            MsgBox("Konnte keine Administratorrechte erhalten." & vbNewLine & ee.Message, MsgBoxStyle.Critical, "Ordner entfernen")
+                            Me.Visible = True
+                        End Try
+                    End If
+                End Try
 
                 LoadDirs()
             End If
@@ -432,6 +447,7 @@ Public Class frmSettings
                                 End
                             Catch ee As Exception
                                 MsgBox("Konnte keine Administratorrechte erhalten." & vbNewLine & ee.Message, MsgBoxStyle.Critical, "Sicherungsverzeichnis ändern")
+                                Me.Visible = True
                             End Try
                         End If
 
