@@ -301,19 +301,23 @@ Public Class MiniBackupTests
 
     <Fact>
     Public Sub Start_CancelStopsAndRemovesPartialFile()
-        Dim strTemp As String = NewTemp()
-        WriteBigFile(strTemp)
-        WriteConfig(strTemp, "r" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Quelle")
-        Dim bckBackup As New Backup
-        AddHandler bckBackup.FileProgress, Sub(strMessage As String, lngCopied As Long, lngTotal As Long, dblProgress As Double, dblBytesPerSecond As Double)
-                                                If dblProgress > 0 AndAlso dblProgress < 1 Then bckBackup.Cancel()
-                                            End Sub
+        ' Without and with MD5 verification.
+        For Each strFlags As String In {"r", "r5"}
+            Dim strTemp As String = NewTemp()
+            WriteBigFile(strTemp)
+            WriteConfig(strTemp, strFlags & vbTab & Path.Combine(strTemp, "src") & vbTab & "Quelle")
+            Dim bckBackup As New Backup
+            AddHandler bckBackup.FileProgress, Sub(strMessage As String, lngCopied As Long, lngTotal As Long, dblProgress As Double, dblBytesPerSecond As Double)
+                                                    If dblProgress > 0 AndAlso dblProgress < 1 Then bckBackup.Cancel()
+                                                End Sub
 
-        bckBackup.Start()
+            Dim sumSummary As Summary = bckBackup.Start()
 
-        Assert.True(bckBackup.Cancelled)
-        Assert.False(File.Exists(Path.Combine(strTemp, "target", "Quelle", "groß.dat")))
-        Assert.Contains("ABGEBROCHEN!", bckBackup.Log)
+            Assert.True(bckBackup.Cancelled)
+            Assert.False(File.Exists(Path.Combine(strTemp, "target", "Quelle", "groß.dat")), strFlags)
+            Assert.Contains("ABGEBROCHEN!", bckBackup.Log)
+            Assert.Equal(0, sumSummary.Errors)
+        Next
     End Sub
 
     <Fact>

@@ -258,6 +258,7 @@ Public Class Backup
                 _sumSummary.Stop(boolPreview)
 
                 RemoveLock(strTargetRoot, staStatus)
+                ProcessStatus(staStatus)
 
                 _stbLog.AppendLine()
                 _stbLog.AppendLine(_sumSummary.ToText(intAliasPath, intDescription))
@@ -602,12 +603,14 @@ Public Class Backup
                                 If Not boolSkip Then
 
                                     'Kopieren
+                                    Dim pgsSource As ProgressStream = Nothing
+                                    Dim strmTarget As io.Stream = Nothing
 
                                     Try
 
 
-                                        Dim pgsSource As New ProgressStream(filSource.OpenRead, "")
-                                        Dim strmTarget As io.Stream = filTarget.Open(FileMode.Create, FileAccess.Write, FileShare.Write)
+                                        pgsSource = New ProgressStream(filSource.OpenRead, "")
+                                        strmTarget = filTarget.Open(FileMode.Create, FileAccess.Write, FileShare.Write)
                                         Dim boolFailed As Boolean = False
                                         Dim boolIsCompressedFile As Boolean = IsCompressedFile(JaldetorIO.Path.GetExtension(filSource.Name))
                                         Dim strMD5_Source As String = ""
@@ -635,7 +638,7 @@ Public Class Backup
 
                                         strmTarget.Close()
 
-                                        If lngCopied <> filSource.Length Then
+                                        If lngCopied <> filSource.Length AndAlso Not _boolCancel Then
 
                                             Dim strMessage As String = String.Format("Fehler beim Sichern der Datei: {0}{1}", vbNewLine, filSource.FullName)
 
@@ -737,8 +740,8 @@ Public Class Backup
                                         filTarget.Attributes = filSource.Attributes
 
                                         ' The archive bit is cleared only on source files that are
-                                        ' not read-only.
-                                        If bdrDir.ResetArchiveBit AndAlso filSource.IsReadOnly = False Then
+                                        ' not read-only, and only when the copy is kept.
+                                        If bdrDir.ResetArchiveBit AndAlso filSource.IsReadOnly = False AndAlso Not boolFailed AndAlso Not _boolCancel Then
 
                                             'Archiv-Attribut löschen
                                             filSource.Attributes = filSource.Attributes And (Not JaldetorIO.FileAttributes.Archive)
@@ -768,6 +771,16 @@ Public Class Backup
                                         RaiseEvent [Error](staStatus)
 
                                         boolSkip = True
+
+                                        ' The streams are closed so that the partial target can be removed.
+                                        Try
+                                            If pgsSource IsNot Nothing Then pgsSource.Close()
+                                            If strmTarget IsNot Nothing Then
+                                                strmTarget.Close()
+                                                JaldetorIO.File.Delete(filTarget.FullName)
+                                            End If
+                                        Catch
+                                        End Try
 
                                     End Try
 
@@ -888,8 +901,8 @@ Public Class Backup
 
                 md5Source = MD5.Create
                 ' In read mode the hash is finalized only when the source read returns 0.
-                ' strReturn_MD5_Source is therefore complete only if the loop ran to the end;
-                ' after a cancel the caller skips the MD5 check.
+                ' strReturn_MD5_Source is therefore read only if the loop was not cancelled,
+                ' and after a cancel the caller skips the MD5 check.
                 stmSource = New CryptoStream(stmSource, md5Source, CryptoStreamMode.Read)
 
             End If
@@ -966,7 +979,7 @@ Public Class Backup
             End If
 
             'MD5-Prüfsumme
-            If md5Source IsNot Nothing Then
+            If md5Source IsNot Nothing AndAlso Not _boolCancel Then
 
                 strReturn_MD5_Source = Common.BytesToHex(md5Source.Hash)
                 md5Source.Clear()

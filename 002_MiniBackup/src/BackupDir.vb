@@ -75,10 +75,10 @@ Public Class BackupDir
             Return Me._strPath
         End Get
         Set(value As String)
+            Me._strPath = value
             If Me._strPath.EndsWith("\") OrElse Me._strPath.EndsWith("/") Then
                 Me._strPath = Me._strPath.Substring(0, Me._strPath.Length - 1)
             End If
-            Me._strPath = value
         End Set
     End Property
     Public Property [Alias] As String

@@ -557,9 +557,9 @@ Public Class Common
         If (boolCirca AndAlso tspSpan.TotalHours >= 23.9) Then
             ' Ein Tag oder mehr.
             tspSpan = New TimeSpan(CLng(System.Math.Round(tspSpan.TotalHours)) * TimeSpan.TicksPerHour)
-        ElseIf (boolCirca AndAlso tspSpan.TotalDays = 0 AndAlso tspSpan.TotalMinutes >= 10) Then
+        ElseIf (boolCirca AndAlso tspSpan.TotalDays < 1 AndAlso tspSpan.TotalMinutes >= 10) Then
 
-            tspSpan = New TimeSpan(CLng(System.Math.Round(tspSpan.TotalMinutes)) * TimeSpan.TicksPerHour)
+            tspSpan = New TimeSpan(CLng(System.Math.Round(tspSpan.TotalMinutes)) * TimeSpan.TicksPerMinute)
         End If
 
 
