@@ -288,6 +288,23 @@ Public Class SearchTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub OpenFile_DeletesFileOnceItsProgramEndsAndEndsIfItIsGone()
+        Dim strTemp As String = NewTemp()
+        ' An executable temp file is its own program: the first ends at once, the second removes
+        ' itself first.
+        For Each strScript As String In {"exit 0", "rm ""$0"""}
+            Dim strFile As String = WriteFile(strTemp, "temp.sh", "#!/bin/sh" & vbLf & strScript & vbLf)
+            Process.Start("chmod", "+x """ & strFile & """").WaitForExit()
+            Using prcOpen As Process = Process.Start(New ProcessStartInfo("mono", "OpenFile.exe """ & strFile & """") With {.WorkingDirectory = ProgramDir, .UseShellExecute = False})
+                Dim boolEnded As Boolean = prcOpen.WaitForExit(20000)
+                If Not boolEnded Then prcOpen.Kill()
+                Assert.True(boolEnded, strScript)
+            End Using
+            Assert.False(File.Exists(strFile))
+        Next
+    End Sub
+
 #End Region
 
 End Class

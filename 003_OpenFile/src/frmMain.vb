@@ -53,14 +53,15 @@ Public Class frmMain
             End Try
         End If
 
-        If boolProcessClosed AndAlso File.Exists(_strFile) Then
+        If boolProcessClosed Then
             ' Stopped before the dialog, because timer ticks still fire while the message box is
             ' open.
             tmrDelete.Stop()
             Try
-                ' An unchanged write time deletes silently; any change needs an explicit Yes.
-                If File.GetLastWriteTime(_strFile) = _datLastWrite OrElse
-                        MsgBox($"Die temporäre Datei {_strFile} wurde geändert, soll sie trotzdem gelöscht werden?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.MsgBoxSetForeground, "Temporäre Datei löschen") = MsgBoxResult.Yes Then
+                ' An unchanged write time deletes silently; any change needs an explicit Yes. A file
+                ' that is already gone only ends the program.
+                If File.Exists(_strFile) AndAlso (File.GetLastWriteTime(_strFile) = _datLastWrite OrElse
+                        MsgBox($"Die temporäre Datei {_strFile} wurde geändert, soll sie trotzdem gelöscht werden?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.MsgBoxSetForeground, "Temporäre Datei löschen") = MsgBoxResult.Yes) Then
                     File.Delete(_strFile)
                 End If
             Catch ex As Exception
