@@ -214,6 +214,14 @@ Public Class SearchTests
 
                 Assert.Equal({"Möchten Sie die aktuelle Version wirklich überschreiben?", "Die Datei wurde wiederhergestellt."}, dlgAnswers.Messages)
             End Using
+
+            ' A damaged copy that cannot be unpacked leaves the original alone.
+            File.WriteAllText(Path.Combine(strTemp, "target", "Quelle", "a.txt.gz"), "kaputt")
+            Using dlgAnswers As New DialogAnswers("OK")
+                ClickMenu(frmSearch, frmSearch.tmiSaveOriginal)
+
+                Assert.StartsWith("Fehler beim Wiederherstellen von", dlgAnswers.Messages.Single())
+            End Using
         End Using
 
         Assert.Equal("alt" & Environment.NewLine, strShown)

@@ -201,6 +201,8 @@ Public Class frmSearch
 
     Private Function RestoreFile(strPath As String, strSaveAs As String, strOriginalPath As String) As Boolean
         Dim boolSuccess As Boolean = False
+        Dim isInput As IO.Stream = Nothing
+        Dim osOutput As IO.Stream = Nothing
         Try
             Dim strReadPath As String = strPath
             Dim strDirectory As String = Path.GetDirectoryName(strSaveAs)
@@ -210,8 +212,7 @@ Public Class frmSearch
             Dim bytBuffer(0 To intBufferSize - 1) As Byte
             ' Checksums are looked up by the original file name in the backup file's directory.
             Dim dicHash As Dictionary(Of String, String) = Common.GetHashes(Path.GetDirectoryName(strPath))
-            Dim isInput As IO.Stream = File.OpenRead(strPath)
-            Dim osOutput As IO.Stream
+            isInput = File.OpenRead(strPath)
             Dim boolIncorrectHash As Boolean = False
             'read the data:
             If Not Directory.Exists(strDirectory) Then
@@ -266,6 +267,9 @@ Public Class frmSearch
             ' A checksum mismatch leaves the written file in place but reports failure.
             boolSuccess = Not boolIncorrectHash
         Catch ex As Exception
+            ' Closed so that the written file can be moved or deleted.
+            If isInput IsNot Nothing Then isInput.Close()
+            If osOutput IsNot Nothing Then osOutput.Close()
             MsgBox(String.Format("Fehler beim Wiederherstellen von {0}:{1}{2}", strSaveAs, vbCrLf, ex.Message), MsgBoxStyle.Exclamation)
         End Try
         Return boolSuccess
@@ -398,7 +402,7 @@ Public Class frmSearch
                 intMaxLength -= 1
             Loop While strTempFileCurrent.Length >= 260 AndAlso intMaxLength > 0 AndAlso File.Exists(strTempFileCurrent) = False
             strTempFile = strTempFileCurrent
-            Me.RestoreFile(strPath, strTempFile, strOriginalPath)
+            Dim boolTempRestored As Boolean = Me.RestoreFile(strPath, strTempFile, strOriginalPath)
 
             Select Case e.ClickedItem.Name
                 Case Me.tmiOpenDefault.Name
@@ -412,12 +416,14 @@ Public Class frmSearch
                     boolTempUsed = True
                 Case Me.tmiSaveAs.Name
                     ' Restores again from the backup through the normal dialog, not from this temp
-                    ' copy.
+                    ' copy, which is therefore removed.
                     Me.btnRestore_Click(Me.btnRestore, Nothing)
+                    boolTempUsed = True
                 Case Me.tmiSaveOriginal.Name
-                    Dim boolRestore As Boolean = True
+                    ' A copy that could not be restored correctly does not replace the original.
+                    Dim boolRestore As Boolean = boolTempRestored
                     Dim boolSuccess As Boolean = False
-                    If File.Exists(strOriginalPath) Then
+                    If boolRestore AndAlso File.Exists(strOriginalPath) Then
                         If MsgBox("Möchten Sie die aktuelle Version wirklich überschreiben?", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question Or MsgBoxStyle.Critical, "Datei wiederherstellen") = MsgBoxResult.Cancel Then
                             boolRestore = False
                         End If

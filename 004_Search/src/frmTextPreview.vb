@@ -22,9 +22,10 @@ Public Class frmTextPreview
             ' Each wheel event changes the size by one point in either direction, kept within 8 to
             ' 36 points.
             Dim dblSize As Single = Math.Min(36.0F, Math.Max(8.0F, txtText.Font.Size + Math.Sign(e.Delta)))
-            Dim fntNew As Font = txtText.Font
-            fntNew = New Font(fntNew.FontFamily, dblSize, fntNew.Style)
+            Dim fntOld As Font = txtText.Font
+            Dim fntNew As Font = New Font(fntOld.FontFamily, dblSize, fntOld.Style)
             txtText.Font = fntNew
+            fntOld.Dispose()
         End If
     End Sub
 
@@ -67,20 +68,24 @@ Public Class frmTextPreview
             Dim intLoadedLines As Integer = 0
 
             intStartLine = vscRegion.Value
-            Do While Not srStreamReader.EndOfStream
-                Dim strLine As String = srStreamReader.ReadLine()
-                intLine += 1
-                ' intLine is counted from 1, and every line after the scrollbar position is kept
-                ' until a page of MAX_LINES lines is full.
-                If intLine > intStartLine AndAlso intLoadedLines < MAX_LINES Then
-                    sbText.AppendLine(strLine)
-                    intLoadedLines += 1
-                ElseIf intLine > intStartLine AndAlso _intLines > 0 Then
-                    Exit Do
-                End If
-            Loop
-
-            srStreamReader.Close()
+            Try
+                Do While Not srStreamReader.EndOfStream
+                    Dim strLine As String = srStreamReader.ReadLine()
+                    intLine += 1
+                    ' intLine is counted from 1, and every line after the scrollbar position is kept
+                    ' until a page of MAX_LINES lines is full.
+                    If intLine > intStartLine AndAlso intLoadedLines < MAX_LINES Then
+                        sbText.AppendLine(strLine)
+                        intLoadedLines += 1
+                    ElseIf intLine > intStartLine AndAlso _intLines > 0 Then
+                        Exit Do
+                    End If
+                Loop
+                ' Taken before the close, which clears the reader's encoding.
+                eEncoding = srStreamReader.CurrentEncoding
+            Finally
+                srStreamReader.Close()
+            End Try
 
             ' The total is counted only once, on the first load. Changing the encoding or
             ' scrolling does not recount it.
@@ -100,8 +105,8 @@ Public Class frmTextPreview
                 ' The reader detects a byte order mark and overrides the chosen encoding. Setting
                 ' the combo raises SelectedIndexChanged, which reloads the text once with that
                 ' encoding. Disabling the combo keeps the user from choosing another one.
-                If srStreamReader.CurrentEncoding.BodyName <> CStr(cboEncoding.SelectedItem) Then
-                    cboEncoding.SelectedItem = srStreamReader.CurrentEncoding.BodyName
+                If eEncoding.BodyName <> CStr(cboEncoding.SelectedItem) Then
+                    cboEncoding.SelectedItem = eEncoding.BodyName
                     cboEncoding.Enabled = False
                 End If
             Catch
@@ -144,7 +149,7 @@ Public Class frmTextPreview
                 ' match, and at least one match exists.
                 Do While True
                     For Each mMatch As Match In moMatches
-                        If mMatch.Index > txtText.SelectionStart + txtSearch.SelectionLength OrElse blnWrapped Then
+                        If mMatch.Index >= txtText.SelectionStart + txtText.SelectionLength OrElse blnWrapped Then
                             txtText.Select(mMatch.Index, mMatch.Length)
                             txtText.ScrollToCaret()
                             Exit Sub
