@@ -263,8 +263,10 @@ Public Class TrayTests
     ''' is not part of this test.
     ''' </summary>
     <Fact>
-    Public Sub Closing_AsksFirst()
-        NewTemp()
+    Public Sub Closing_AsksFirstAndCancelsARunningBackup()
+        Dim strTemp As String = NewTemp()
+        WriteBigFile(strTemp)
+        WriteConfig(strTemp, "r5" & vbTab & Path.Combine(strTemp, "src") & vbTab & "Quelle")
 
         Using frmTray As New frmTray
             frmTray.Show()
@@ -274,10 +276,16 @@ Public Class TrayTests
                 Assert.StartsWith("Wenn Sie das Programm beenden, wird nicht mehr regelmäßig gesichert!", dlgAnswers.Messages.Single())
             End Using
             Assert.False(frmTray.IsDisposed)
+            frmTray.btnStart.PerformClick()
+            WaitFor(Function() frmTray.btnStart.Text = "Sicherung abbrechen")
+            Dim bckBackup As Backup = CType(GetPrivate(frmTray, "_bckBackup"), Backup)
             Using New DialogAnswers("Yes")
                 frmTray.Close()
             End Using
             Assert.True(frmTray.IsDisposed)
+            Assert.False(bckBackup.IsRunning)
+            Assert.True(bckBackup.Cancelled)
+            Assert.False(File.Exists(Path.Combine(strTemp, "target", "Quelle", "groß.dat")))
         End Using
     End Sub
 

@@ -25,6 +25,7 @@ Public Class frmTray
     ''' </summary>
     Private _dicLastChanges As New Dictionary(Of String, Date) 'Letzte Änderung aller überwachten Dateien/Ordner
     Private _dicFSWatchers As New Dictionary(Of String, FileSystemWatcher)
+    Private _thrBackupThread As Thread
 
     'Dateilisten für die aktuelle Sicherung:
     Private _lstCopied As List(Of String)
@@ -68,7 +69,7 @@ Public Class frmTray
 
     ''' <summary>
     ''' Only a close by the user asks for confirmation. Shutdown and other close reasons go straight
-    ''' through to disposing the watchers.
+    ''' through to cancelling a running backup and disposing the watchers.
     ''' </summary>
     Private Sub frmTray_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
@@ -82,6 +83,15 @@ Public Class frmTray
 
         'FSWatcher vernichten, wenn wirklich geschlossen wird:
         If e.Cancel = False Then
+            ' A running backup is cancelled and awaited, so that it removes its partial file and
+            ' no longer reports to this window.
+            If _thrBackupThread IsNot Nothing AndAlso _thrBackupThread.IsAlive Then
+                _bckBackup.Cancel()
+                Do While _thrBackupThread.IsAlive
+                    Application.DoEvents()
+                Loop
+            End If
+
             For Each strQuellPfad As String In _dicFSWatchers.Keys
                 _dicFSWatchers(strQuellPfad).Dispose()
             Next
@@ -227,7 +237,7 @@ Public Class frmTray
             _bckBackup = New Backup
             ' Backup.Start runs on this thread, so every Backup event arrives off the UI thread.
             ' That is why the handlers check InvokeRequired.
-            Dim _thrBackupThread As New Thread(AddressOf _bckBackup.Start) With {
+            _thrBackupThread = New Thread(AddressOf _bckBackup.Start) With {
                 .Priority = ThreadPriority.BelowNormal
             }
             _thrBackupThread.Start()
@@ -315,7 +325,7 @@ Public Class frmTray
         GetStatusNode = tndResult
 
         If strSubNode.Length > 0 Then
-            nodFind = trvStatus.Nodes.Find(strSubNode, False)
+            nodFind = tndResult.Nodes.Find(strSubNode, False)
             If nodFind.Length > 0 Then tndGrandparent = nodFind(0)
             If tndGrandparent Is Nothing Then
                 tndGrandparent = tndResult.Nodes.Add(strSubNode, strSubNode)
@@ -775,7 +785,8 @@ Public Class frmTray
                         If JaldetorIO.Directory.Exists(strQuellPfad) Then
 
                             _dicFSWatchers(strQuellPfad) = New FileSystemWatcher(strQuellPfad) With {
-                                .IncludeSubdirectories = bdrDir.Recursive
+                                .IncludeSubdirectories = bdrDir.Recursive,
+                                .SynchronizingObject = Me
                             }
                             AddHandler _dicFSWatchers(strQuellPfad).Changed, AddressOf EVENT_FSW_Change
                             AddHandler _dicFSWatchers(strQuellPfad).Created, AddressOf EVENT_FSW_Change
@@ -835,8 +846,8 @@ Public Class frmTray
 
         If fswWatcher IsNot Nothing Then
 
-            ' Keyed by the watcher's Path, which equals the source path used as dictionary key. No
-            ' SynchronizingObject is set, so this runs on a thread-pool thread.
+            ' Keyed by the watcher's Path, which equals the source path used as dictionary key. The
+            ' form is the SynchronizingObject, so this runs on the UI thread.
             _dicLastChanges(fswWatcher.Path) = Now
 
             'Watcher nur solange haben, wie die Startzeit - damit auch nach einer Anpassung abgeschlossen werden kann.
@@ -853,7 +864,7 @@ Public Class frmTray
     Private Sub trvStatus_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles trvStatus.NodeMouseDoubleClick
         Dim strSearchText As String = CStr(e.Node.Tag)
         If strSearchText Is Nothing Then strSearchText = ""
-        If strSearchText.Length > 0 Then
+        If strSearchText.Length > 0 AndAlso _boolCanSearch Then
             Dim frmSearch As New Search.frmSearch
             frmSearch.Show()
             frmSearch.StartSearch(strSearchText, False)
