@@ -1,4 +1,4 @@
-Imports Delimon.Win32.IO, JaldetorIO = Delimon.Win32.IO, io = System.IO
+Imports Delimon.Win32.IO, DelimonIO = Delimon.Win32.IO, io = System.IO
 Imports ICSharpCode.SharpZipLib, ICSharpCode.SharpZipLib.GZip, ICSharpCode.SharpZipLib.BZip2
 Imports System.Security.Cryptography
 
@@ -196,9 +196,9 @@ Public Class Backup
 
                                     Dim strIncrementalRoot As String = dirSource.GetIncrementalRoot(strTargetRoot)
 
-                                    If JaldetorIO.Directory.Exists(strIncrementalRoot) Then
+                                    If DelimonIO.Directory.Exists(strIncrementalRoot) Then
 
-                                        Dim strDirs() As String = JaldetorIO.Directory.GetDirectories(strIncrementalRoot)
+                                        Dim strDirs() As String = DelimonIO.Directory.GetDirectories(strIncrementalRoot)
                                         Array.Sort(strDirs)
 
                                         For Each strDir As String In strDirs
@@ -346,7 +346,7 @@ Public Class Backup
     ''' folder under the backup folder or under this run's incremental folder. Errors are raised as
     ''' events, and the last one is also left in staStatus.
     ''' </summary>
-    Private Function RunBackup(ByVal bdrDir As BackupDir, ByVal driSource As JaldetorIO.DirectoryInfo, ByVal strTargetRoot As String, ByVal boolRecursive As Boolean, Optional ByRef staStatus As Status = Nothing) As Boolean
+    Private Function RunBackup(ByVal bdrDir As BackupDir, ByVal driSource As DelimonIO.DirectoryInfo, ByVal strTargetRoot As String, ByVal boolRecursive As Boolean, Optional ByRef staStatus As Status = Nothing) As Boolean
 
         Dim lstInclude As List(Of String) = bdrDir.Include
         Dim lstIgnore As List(Of String) = bdrDir.Ignore
@@ -357,7 +357,7 @@ Public Class Backup
 
             Try
 
-                For Each dirSource As JaldetorIO.DirectoryInfo In driSource.GetDirectories
+                For Each dirSource As DelimonIO.DirectoryInfo In driSource.GetDirectories
 
                     Dim strFullPath As String = dirSource.FullName
 
@@ -370,7 +370,7 @@ Public Class Backup
                     ' Ignore entries are case-insensitive substrings of the full path. A skipped
                     ' folder is reported through FileSkipped, counted as ignored, and nothing
                     ' below it is visited.
-                    If (bdrDir.NoHiddenDirectories AndAlso (dirSource.Attributes And JaldetorIO.FileAttributes.Hidden) = JaldetorIO.FileAttributes.Hidden) OrElse _
+                    If (bdrDir.NoHiddenDirectories AndAlso (dirSource.Attributes And DelimonIO.FileAttributes.Hidden) = DelimonIO.FileAttributes.Hidden) OrElse _
                        (lstIgnore.Count > 0 AndAlso lstIgnore.Exists(Function(strIgnore As String) strFullPath.IndexOf(strIgnore, StringComparison.OrdinalIgnoreCase) > -1)) Then
 
                         RaiseEvent FileSkipped(strFullPath, "", strFullPath)
@@ -400,7 +400,7 @@ Public Class Backup
         RaiseEvent Progress(_sumSummary)
 
         'Dateien
-        Dim aryFiles() As JaldetorIO.FileInfo = driSource.GetFiles
+        Dim aryFiles() As DelimonIO.FileInfo = driSource.GetFiles
 
         ' A folder's own files are handled after all of its subfolders.
         If aryFiles IsNot Nothing AndAlso aryFiles.Length > 0 AndAlso Not _boolCancel Then
@@ -443,13 +443,13 @@ Public Class Backup
 
             End If
 
-            Dim strTargetDir As String = JaldetorIO.Path.Combine(strBackupDir, strRelativeFolder)
+            Dim strTargetDir As String = DelimonIO.Path.Combine(strBackupDir, strRelativeFolder)
 
             'Dateien einlesen (Existenz)
 
-            If JaldetorIO.Directory.Exists(strTargetDir) Then
+            If DelimonIO.Directory.Exists(strTargetDir) Then
 
-                Dim strFiles() As String = JaldetorIO.Directory.GetFiles(strTargetDir)
+                Dim strFiles() As String = DelimonIO.Directory.GetFiles(strTargetDir)
 
                 For Each strFile As String In strFiles
 
@@ -466,18 +466,18 @@ Public Class Backup
 
             End If
 
-            For Each filSource As JaldetorIO.FileInfo In aryFiles
+            For Each filSource As DelimonIO.FileInfo In aryFiles
 
                 Dim strFullPath As String = ""
                 Dim strCheck_FullPath As String = filSource.FullName
                 Dim boolIgnore As Boolean = False
 
-                Dim filTarget As JaldetorIO.FileInfo = Nothing
-                Dim filRealTarget As JaldetorIO.FileInfo = Nothing
+                Dim filTarget As DelimonIO.FileInfo = Nothing
+                Dim filRealTarget As DelimonIO.FileInfo = Nothing
                 Dim strFullPath_Source As String = filSource.FullName
 
                 'Ausschliessen?
-                If (boolNoHiddenFiles AndAlso (filSource.Attributes And JaldetorIO.FileAttributes.Hidden) = JaldetorIO.FileAttributes.Hidden) OrElse _
+                If (boolNoHiddenFiles AndAlso (filSource.Attributes And DelimonIO.FileAttributes.Hidden) = DelimonIO.FileAttributes.Hidden) OrElse _
                    (lstIgnore.Count > 0 AndAlso lstIgnore.Exists(Function(strIgnore As String) strCheck_FullPath.IndexOf(strIgnore, StringComparison.OrdinalIgnoreCase) > -1)) Then
 
                     boolIgnore = True
@@ -495,7 +495,7 @@ Public Class Backup
                 If Not boolIgnore Then
 
                     'Zieldatei ermitteln
-                    Dim strTargetFile As String = JaldetorIO.Path.Combine(strRelativeFolder, JaldetorIO.Path.GetFileName(strCheck_FullPath))
+                    Dim strTargetFile As String = DelimonIO.Path.Combine(strRelativeFolder, DelimonIO.Path.GetFileName(strCheck_FullPath))
 
                     'Soll das Quellverzeichnis im Anzeigenamen durch den Alias ersetzt werden?
                     If bdrDir.Alias.Length > 0 Then
@@ -517,9 +517,9 @@ Public Class Backup
 
                     End If
 
-                    strFullPath = JaldetorIO.Path.Combine(strBackupDir, strTargetFile)
+                    strFullPath = DelimonIO.Path.Combine(strBackupDir, strTargetFile)
 
-                    filTarget = New JaldetorIO.FileInfo(strFullPath)
+                    filTarget = New DelimonIO.FileInfo(strFullPath)
 
                     ' In incremental mode the new copy goes into this run's incremental folder
                     ' (filTarget). Check compares against the latest existing backup of the same
@@ -529,7 +529,7 @@ Public Class Backup
                         'Letzte aktuelle Sicherung ermitteln
                         Dim strLatestBackup As String = bdrDir.GetLatestBackup(strTargetRoot, strTargetFile)
 
-                        filRealTarget = New JaldetorIO.FileInfo(strLatestBackup)
+                        filRealTarget = New DelimonIO.FileInfo(strLatestBackup)
 
                     Else
 
@@ -555,7 +555,7 @@ Public Class Backup
                                 ' folder for this lookup.
                                 Try
 
-                                    JaldetorIO.File.Move(filTarget.FullName & ".Im_Quellverzeichnis_gelöscht", filTarget.FullName)
+                                    DelimonIO.File.Move(filTarget.FullName & ".Im_Quellverzeichnis_gelöscht", filTarget.FullName)
 
                                 Catch ex As Exception
 
@@ -574,7 +574,7 @@ Public Class Backup
                                 If Not filTarget.Directory.Exists Then
 
                                     Try
-                                        JaldetorIO.Directory.CreateDirectory(filTarget.Directory.FullName)
+                                        DelimonIO.Directory.CreateDirectory(filTarget.Directory.FullName)
                                     Catch ex As Exception
 
                                         ' Unlike the other errors here, this one is not raised at
@@ -612,7 +612,7 @@ Public Class Backup
                                         pgsSource = New ProgressStream(filSource.OpenRead, "")
                                         strmTarget = filTarget.Open(FileMode.Create, FileAccess.Write, FileShare.Write)
                                         Dim boolFailed As Boolean = False
-                                        Dim boolIsCompressedFile As Boolean = IsCompressedFile(JaldetorIO.Path.GetExtension(filSource.Name))
+                                        Dim boolIsCompressedFile As Boolean = IsCompressedFile(DelimonIO.Path.GetExtension(filSource.Name))
                                         Dim strMD5_Source As String = ""
 
                                         RaiseEvent FileCopied(strFullPath_Source, strTargetFile, filSource.FullName)
@@ -744,7 +744,7 @@ Public Class Backup
                                         If bdrDir.ResetArchiveBit AndAlso filSource.IsReadOnly = False AndAlso Not boolFailed AndAlso Not _boolCancel Then
 
                                             'Archiv-Attribut löschen
-                                            filSource.Attributes = filSource.Attributes And (Not JaldetorIO.FileAttributes.Archive)
+                                            filSource.Attributes = filSource.Attributes And (Not DelimonIO.FileAttributes.Archive)
                                             filSource.Refresh()
 
 
@@ -756,7 +756,7 @@ Public Class Backup
                                         ' and the counters below report it as not created.
                                         If _boolCancel OrElse boolFailed Then
                                             'Fehler beim Kopieren, Datei löschen!
-                                            JaldetorIO.File.Delete(filTarget.FullName)
+                                            DelimonIO.File.Delete(filTarget.FullName)
                                         End If
 
                                         RaiseEvent FileProgress(pgsSource.Message, pgsSource.BytesRead, pgsSource.BytesToRead, 1, pgsSource.BytesPerSecond)
@@ -777,7 +777,7 @@ Public Class Backup
                                             If pgsSource IsNot Nothing Then pgsSource.Close()
                                             If strmTarget IsNot Nothing Then
                                                 strmTarget.Close()
-                                                JaldetorIO.File.Delete(filTarget.FullName)
+                                                DelimonIO.File.Delete(filTarget.FullName)
                                             End If
                                         Catch
                                         End Try
@@ -1010,7 +1010,7 @@ Public Class Backup
                                  Optional ByRef staStatus As Status = Nothing, _
                                  Optional ByVal boolAllDeleted As Boolean = False) As Boolean
 
-        If JaldetorIO.Directory.Exists(strBackupDir) AndAlso Not _boolCancel Then
+        If DelimonIO.Directory.Exists(strBackupDir) AndAlso Not _boolCancel Then
 
             Dim strUsedPath As String = bdrDir.Path
             Dim strFiles() As String = Nothing
@@ -1021,14 +1021,14 @@ Public Class Backup
 
                 Try
 
-                    For Each strDir As String In JaldetorIO.Directory.GetDirectories(strBackupDir)
+                    For Each strDir As String In DelimonIO.Directory.GetDirectories(strBackupDir)
 
                         ' The incremental backups folder is never walked from here.
-                        If Not JaldetorIO.Path.GetFileName(strDir).Equals(".Inkrementelle Sicherungen", StringComparison.OrdinalIgnoreCase) Then
+                        If Not DelimonIO.Path.GetFileName(strDir).Equals(".Inkrementelle Sicherungen", StringComparison.OrdinalIgnoreCase) Then
 
-                            Dim strTargetSubdir As String = JaldetorIO.Path.Combine(strTargetDir, JaldetorIO.Path.GetFileName(strDir))
+                            Dim strTargetSubdir As String = DelimonIO.Path.Combine(strTargetDir, DelimonIO.Path.GetFileName(strDir))
                             ' A missing source subfolder marks everything below it as deleted.
-                            Dim boolSub_AllDeleted As Boolean = (boolAllDeleted OrElse Not JaldetorIO.Directory.Exists(strTargetSubdir))
+                            Dim boolSub_AllDeleted As Boolean = (boolAllDeleted OrElse Not DelimonIO.Directory.Exists(strTargetSubdir))
 
                             MarkDeleted(bdrDir, strDir, strTargetSubdir, strTargetRoot, staStatus, boolSub_AllDeleted)
 
@@ -1050,7 +1050,7 @@ Public Class Backup
             'Dateien prüfen
             Try
 
-                strFiles = JaldetorIO.Directory.GetFiles(strBackupDir)
+                strFiles = DelimonIO.Directory.GetFiles(strBackupDir)
 
             Catch ex As Exception
 
@@ -1090,7 +1090,7 @@ Public Class Backup
                             ' "C:\Data", GZip on and backup file "Bilder\a.txt.gz": strFullPath
                             ' becomes "C:\Data\Bilder\a.txt", strFullRelativePath
                             ' "Bilder\a.txt.gz" and strFullRelativePath_Source "Bilder\a.txt".
-                            strFullPath = JaldetorIO.Path.Combine(strTargetDir, JaldetorIO.Path.GetFileName(strFile))
+                            strFullPath = DelimonIO.Path.Combine(strTargetDir, DelimonIO.Path.GetFileName(strFile))
 
                             Dim strFullRelativePath As String = strFullPath.Substring(strUsedPath.Length)
 
@@ -1106,12 +1106,12 @@ Public Class Backup
                                (boolGZip AndAlso strFile.EndsWith(".gz", StringComparison.OrdinalIgnoreCase)) Then
 
                                 'Komprimierte Datei
-                                strFullPath = JaldetorIO.Path.Combine(strTargetDir, JaldetorIO.Path.GetFileNameWithoutExtension(strFile))
-                                strFullRelativePath_Source = strFullRelativePath.Substring(0, strFullRelativePath.Length - JaldetorIO.Path.GetExtension(strFullRelativePath).Length)
+                                strFullPath = DelimonIO.Path.Combine(strTargetDir, DelimonIO.Path.GetFileNameWithoutExtension(strFile))
+                                strFullRelativePath_Source = strFullRelativePath.Substring(0, strFullRelativePath.Length - DelimonIO.Path.GetExtension(strFullRelativePath).Length)
 
                             End If
 
-                            If boolAllDeleted OrElse Not JaldetorIO.File.Exists(strFullPath) Then
+                            If boolAllDeleted OrElse Not DelimonIO.File.Exists(strFullPath) Then
                                 Dim boolDeleted As Boolean = False
 
                                 If bdrDir.Incremental Then
@@ -1123,15 +1123,15 @@ Public Class Backup
 
                                     If Not strLatestBackup.EndsWith(".Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
 
-                                        Dim strIncrementalDeleteMarker As String = JaldetorIO.Path.Combine(bdrDir.GetIncrementalDir(strTargetRoot, _sumSummary.Date_Start), strFullRelativePath_Source)
-                                        Dim strIncrementalDeleteMarkerDir As String = JaldetorIO.Path.GetDirectoryName(strIncrementalDeleteMarker)
+                                        Dim strIncrementalDeleteMarker As String = DelimonIO.Path.Combine(bdrDir.GetIncrementalDir(strTargetRoot, _sumSummary.Date_Start), strFullRelativePath_Source)
+                                        Dim strIncrementalDeleteMarkerDir As String = DelimonIO.Path.GetDirectoryName(strIncrementalDeleteMarker)
                                         Dim strIncrementalDeleteMarkerFile As String = strIncrementalDeleteMarker & ".Im_Quellverzeichnis_gelöscht"
 
-                                        If Not JaldetorIO.Directory.Exists(strIncrementalDeleteMarkerDir) Then
-                                            JaldetorIO.Directory.CreateDirectory(strIncrementalDeleteMarkerDir)
+                                        If Not DelimonIO.Directory.Exists(strIncrementalDeleteMarkerDir) Then
+                                            DelimonIO.Directory.CreateDirectory(strIncrementalDeleteMarkerDir)
                                         End If
 
-                                        JaldetorIO.File.WriteAllText(strIncrementalDeleteMarkerFile, "Priterex MiniBackup Loeschmarker", System.Text.Encoding.ASCII)
+                                        DelimonIO.File.WriteAllText(strIncrementalDeleteMarkerFile, "Priterex MiniBackup Loeschmarker", System.Text.Encoding.ASCII)
                                         boolDeleted = True
 
                                     End If
@@ -1140,7 +1140,7 @@ Public Class Backup
 
                                     ' Full or mirror mode renames the backup in place. RunBackup
                                     ' renames it back if the source file returns.
-                                    JaldetorIO.File.Move(strFile, strFile & ".Im_Quellverzeichnis_gelöscht")
+                                    DelimonIO.File.Move(strFile, strFile & ".Im_Quellverzeichnis_gelöscht")
                                     boolDeleted = True
 
                                 End If
@@ -1202,13 +1202,13 @@ Public Class Backup
         'Ohne Dateiangabe wird das Standard-Logfile im Hauptsicherungsverzeichnis verwendet.
         If strFile.Length = 0 Then
 
-            strFile = JaldetorIO.Path.Combine(Common.GetTargetRoot(Nothing), DEFAULT_LOG_FILE)
+            strFile = DelimonIO.Path.Combine(Common.GetTargetRoot(Nothing), DEFAULT_LOG_FILE)
 
         End If
 
         Try
 
-            JaldetorIO.File.WriteAllText(strFile, _stbLog.ToString, System.Text.Encoding.UTF8)
+            DelimonIO.File.WriteAllText(strFile, _stbLog.ToString, System.Text.Encoding.UTF8)
 
         Catch ex As Exception
 
@@ -1387,7 +1387,7 @@ Public Class Backup
 
         Try
 
-            JaldetorIO.File.WriteAllText(Common.GetLockFile(strTargetRoot, Nothing), Process.GetCurrentProcess.Id.ToString, System.Text.Encoding.ASCII)
+            DelimonIO.File.WriteAllText(Common.GetLockFile(strTargetRoot, Nothing), Process.GetCurrentProcess.Id.ToString, System.Text.Encoding.ASCII)
 
         Catch ex As Exception
 
@@ -1409,8 +1409,8 @@ Public Class Backup
 
             Dim strLockFile As String = Common.GetLockFile(strTargetRoot, Nothing)
 
-            If JaldetorIO.File.Exists(strLockFile) Then
-                JaldetorIO.File.Delete(strLockFile)
+            If DelimonIO.File.Exists(strLockFile) Then
+                DelimonIO.File.Delete(strLockFile)
             End If
 
         Catch ex As Exception
@@ -1435,7 +1435,7 @@ Public Class Backup
 
             Dim strLockFile As String = Common.GetLockFile(strTargetRoot, Nothing)
 
-            If JaldetorIO.File.Exists(strLockFile) Then
+            If DelimonIO.File.Exists(strLockFile) Then
 
                 Dim intProcessId As Integer = 0
 

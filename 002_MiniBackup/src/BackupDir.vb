@@ -137,14 +137,14 @@ Public Class BackupDir
         Get
             Return Me.Path.Length > 0 AndAlso _
                 Me.Path.IndexOfAny(System.IO.Path.GetInvalidPathChars()) = -1 AndAlso _
-                JaldetorIO.Directory.Exists(Me.Path)
+                DelimonIO.Directory.Exists(Me.Path)
         End Get
     End Property
     Public ReadOnly Property DirectoryNotFound As Boolean
         Get
             ' An empty path is neither valid nor reported as not found.
             Return Me.Path.Length > 0 AndAlso _
-                Not JaldetorIO.Directory.Exists(Me.Path)
+                Not DelimonIO.Directory.Exists(Me.Path)
         End Get
     End Property
     Public ReadOnly Property ResetArchiveBit As Boolean
@@ -373,8 +373,8 @@ Public Class BackupDir
         sbReturn.Append(String.Join("|", Me.Ignore.ToArray))
         Return sbReturn.ToString
     End Function
-    Public Function GetDirectoryInfo() As JaldetorIO.DirectoryInfo
-        Return New JaldetorIO.DirectoryInfo(Me.Path)
+    Public Function GetDirectoryInfo() As DelimonIO.DirectoryInfo
+        Return New DelimonIO.DirectoryInfo(Me.Path)
     End Function
     Public Function HasBackup(strTargetRoot As String) As Boolean
         ' Keeps the incremental flag unchanged and checks the history root, not this week's or
@@ -388,7 +388,7 @@ Public Class BackupDir
         Dim intWeekOfYear As Integer
         strReturn = strTargetRoot
         If Me.Alias.Length > 0 Then
-            strReturn = JaldetorIO.Path.Combine(strReturn, Me.Alias)
+            strReturn = DelimonIO.Path.Combine(strReturn, Me.Alias)
         Else
             ' Without an alias, every drive and folder part becomes its own level. For
             ' example, "C:\Daten\Fotos" under root "E:\Backup" gives
@@ -396,7 +396,7 @@ Public Class BackupDir
             arrMessure = Me.Path.Split({CChar(":"), CChar("/"), CChar("\")})
             For Each strDirPart As String In arrMessure
                 If strDirPart.Length > 0 Then
-                    strReturn = JaldetorIO.Path.Combine(strReturn, strDirPart)
+                    strReturn = DelimonIO.Path.Combine(strReturn, strDirPart)
                 End If
             Next
         End If
@@ -409,24 +409,24 @@ Public Class BackupDir
                 intWeekOfYear = Threading.Thread.CurrentThread.CurrentCulture.Calendar.GetWeekOfYear(datMonday, Globalization.CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday)
                 ' The year is taken from the Monday, so a week spanning New Year gets the
                 ' Monday's year. The week number is padded to two digits, as in "KW 07".
-                strReturn = JaldetorIO.Path.Combine(strReturn, String.Format("{0} - KW {1}", datMonday.ToString(BackupDir.FORMAT_HISTORY_WEEK), intWeekOfYear.ToString("0#")))
+                strReturn = DelimonIO.Path.Combine(strReturn, String.Format("{0} - KW {1}", datMonday.ToString(BackupDir.FORMAT_HISTORY_WEEK), intWeekOfYear.ToString("0#")))
             End If
             If Me.History_Month Then
-                strReturn = JaldetorIO.Path.Combine(strReturn, Now.ToString(BackupDir.FORMAT_HISTORY_MONTH))
+                strReturn = DelimonIO.Path.Combine(strReturn, Now.ToString(BackupDir.FORMAT_HISTORY_MONTH))
             End If
         End If
         If Not boolKeepIncremental Then
             ' Side effect: when the target folder does not exist yet, incremental mode is
             ' switched off for this object for good, so the first run into a new history
             ' folder writes a full backup. ToString then no longer writes "i".
-            If Me._boolIncremental AndAlso Not JaldetorIO.Directory.Exists(strReturn) Then
+            If Me._boolIncremental AndAlso Not DelimonIO.Directory.Exists(strReturn) Then
                 Me._boolIncremental = False
             End If
         End If
         Return strReturn
     End Function
     Public Function GetIncrementalRoot(strTargetRoot As String) As String
-        Return JaldetorIO.Path.Combine(Me.GetBackupDir(strTargetRoot), BackupDir.INCREMENTAL_DIR_NAME)
+        Return DelimonIO.Path.Combine(Me.GetBackupDir(strTargetRoot), BackupDir.INCREMENTAL_DIR_NAME)
     End Function
     Public Function GetIncrementalDir(strTargetRoot As String, Optional datDate As Date = Nothing) As String
         Dim strReturn As String
@@ -436,7 +436,7 @@ Public Class BackupDir
         If datDate = Nothing Then
             datDate = Now
         End If
-        strReturn = JaldetorIO.Path.Combine(Me.GetIncrementalRoot(strTargetRoot), datDate.ToString(strFormat))
+        strReturn = DelimonIO.Path.Combine(Me.GetIncrementalRoot(strTargetRoot), datDate.ToString(strFormat))
         Return strReturn
     End Function
     Public Sub ResetIncrementalFileList()
@@ -455,12 +455,12 @@ Public Class BackupDir
         Dim strDir As String
         Dim strRelativeDir As String
         strBackupDir = Me.GetBackupDir(strTargetRoot)
-        strIncrementalRoot = JaldetorIO.Path.Combine(strBackupDir, BackupDir.INCREMENTAL_DIR_NAME)
+        strIncrementalRoot = DelimonIO.Path.Combine(strBackupDir, BackupDir.INCREMENTAL_DIR_NAME)
         strReturn = ""
         strOriginalFile = ""
         If (Me.BZip2 AndAlso strFile.EndsWith(".bz2", StringComparison.OrdinalIgnoreCase)) _
             OrElse (Me.GZip AndAlso strFile.EndsWith(".gz", StringComparison.OrdinalIgnoreCase)) Then
-            strOriginalFile = strFile.Substring(0, strFile.Length - JaldetorIO.Path.GetExtension(strFile).Length)
+            strOriginalFile = strFile.Substring(0, strFile.Length - DelimonIO.Path.GetExtension(strFile).Length)
         End If
         If Me.Incremental Then
             strOriginalFileRelative = strFile
@@ -474,8 +474,8 @@ Public Class BackupDir
             ' The cache is built once and is not tied to strTargetRoot. Call
             ' ResetIncrementalFileList before using another target root or after moving sets.
             If Me._dicIncrementalBackupFiles Is Nothing Then
-                If JaldetorIO.Directory.Exists(strIncrementalRoot) Then
-                    arrDirs = JaldetorIO.Directory.GetDirectories(JaldetorIO.Path.Combine(Me.GetBackupDir(strTargetRoot), BackupDir.INCREMENTAL_DIR_NAME))
+                If DelimonIO.Directory.Exists(strIncrementalRoot) Then
+                    arrDirs = DelimonIO.Directory.GetDirectories(DelimonIO.Path.Combine(Me.GetBackupDir(strTargetRoot), BackupDir.INCREMENTAL_DIR_NAME))
 
                     Dim datNow As Date = Now
                     ' Set folders are sorted in ascending time order, so a later set
@@ -487,7 +487,7 @@ Public Class BackupDir
                         ' The archive folder holds sets that are no longer needed, and they
                         ' must not count as current backups.
                         If Not strDir.EndsWith(BackupDir.UNUSED_INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase) Then
-                            lstFiles = JaldetorIO.Directory.GetFiles(strDir, "*", Delimon.Win32.IO.SearchOption.AllDirectories, Nothing, False)
+                            lstFiles = DelimonIO.Directory.GetFiles(strDir, "*", DelimonIO.SearchOption.AllDirectories, Nothing, False)
                             For Each strFullFile As String In lstFiles
                                 strRelativeDir = strFullFile.Substring(strDir.Length)
                                 ' Keys are lower-case relative paths with a leading separator,
@@ -537,19 +537,19 @@ Public Class BackupDir
         ' Falls back to the full backup folder. If neither the file nor a marker exists, the
         ' plain path is still returned, so callers must check that it exists.
         If strReturn.Length = 0 Then
-            strReturn = JaldetorIO.Path.Combine(strBackupDir, strFile)
-            If Not JaldetorIO.File.Exists(strReturn) AndAlso JaldetorIO.File.Exists(strReturn & BackupDir.DELETED_SUFFIX) Then
+            strReturn = DelimonIO.Path.Combine(strBackupDir, strFile)
+            If Not DelimonIO.File.Exists(strReturn) AndAlso DelimonIO.File.Exists(strReturn & BackupDir.DELETED_SUFFIX) Then
                 strReturn = strReturn & BackupDir.DELETED_SUFFIX
-            ElseIf strOriginalFile.Length > 0 AndAlso Not JaldetorIO.File.Exists(strReturn) AndAlso JaldetorIO.File.Exists(JaldetorIO.Path.Combine(strBackupDir, strOriginalFile) & BackupDir.DELETED_SUFFIX) Then
-                strReturn = JaldetorIO.Path.Combine(strBackupDir, strOriginalFile) & BackupDir.DELETED_SUFFIX
+            ElseIf strOriginalFile.Length > 0 AndAlso Not DelimonIO.File.Exists(strReturn) AndAlso DelimonIO.File.Exists(DelimonIO.Path.Combine(strBackupDir, strOriginalFile) & BackupDir.DELETED_SUFFIX) Then
+                strReturn = DelimonIO.Path.Combine(strBackupDir, strOriginalFile) & BackupDir.DELETED_SUFFIX
             End If
         End If
         Return strReturn
     End Function
     Public Function Check(strSourceFile As String, strTargetFile As String) As Boolean
-        Return Me.Check(New JaldetorIO.FileInfo(strSourceFile), New JaldetorIO.FileInfo(strTargetFile))
+        Return Me.Check(New DelimonIO.FileInfo(strSourceFile), New DelimonIO.FileInfo(strTargetFile))
     End Function
-    Public Function Check(fliSourceFile As Delimon.Win32.IO.FileInfo, fliTargetFile As JaldetorIO.FileInfo) As Boolean
+    Public Function Check(fliSourceFile As DelimonIO.FileInfo, fliTargetFile As DelimonIO.FileInfo) As Boolean
         Dim boolReturn As Boolean = False
         If fliSourceFile IsNot Nothing AndAlso fliTargetFile IsNot Nothing Then
             ' A missing target, or a target that is only a deletion marker, always has to be
@@ -603,25 +603,25 @@ Public Class BackupDir
         Dim strArchive_Incremental As String
         lstReturn = New List(Of RestorePoint)
         strHistoryRoot = Me.GetBackupDir(strTargetRoot, True)
-        If JaldetorIO.Directory.Exists(strHistoryRoot) Then
-            arrRestore_Monthly = JaldetorIO.Directory.GetDirectories(strHistoryRoot)
+        If DelimonIO.Directory.Exists(strHistoryRoot) Then
+            arrRestore_Monthly = DelimonIO.Directory.GetDirectories(strHistoryRoot)
             Array.Sort(arrRestore_Monthly)
             ' Dated folders are listed only when every subfolder ends in "yyyy-MM" or "yyyy -
             ' KW n". A single other folder makes the whole root one restore point without
             ' history.
             If arrRestore_Monthly.Length > 0 AndAlso Array.FindAll(Of String)(arrRestore_Monthly, Function(Item As String) System.Text.RegularExpressions.Regex.IsMatch(Item, BackupDir.PATTERN_HISTORY)).Length = arrRestore_Monthly.Length Then
                 For Each strRestorePoint_Monthly In arrRestore_Monthly
-                    lstReturn.Add(New BackupDir.RestorePoint With {.Name = JaldetorIO.Path.GetFileName(strRestorePoint_Monthly), .Path = strRestorePoint_Monthly, .ParentName = ""})
+                    lstReturn.Add(New BackupDir.RestorePoint With {.Name = DelimonIO.Path.GetFileName(strRestorePoint_Monthly), .Path = strRestorePoint_Monthly, .ParentName = ""})
                 Next
             Else
                 lstReturn.Add(New BackupDir.RestorePoint With {.Name = BackupDir.RESTORE_POINT_NAME_NOHISTORY, .Path = strHistoryRoot, .ParentName = ""})
             End If
             For intRestoreIndex As Integer = 0 To lstReturn.Count - 1
                 objRestorePoint = lstReturn.Item(intRestoreIndex)
-                strIncrementalDirectory = JaldetorIO.Path.Combine(objRestorePoint.Path, BackupDir.INCREMENTAL_DIR_NAME)
+                strIncrementalDirectory = DelimonIO.Path.Combine(objRestorePoint.Path, BackupDir.INCREMENTAL_DIR_NAME)
                 objRestorePoint.IncrementalPoints = New List(Of RestorePoint)
-                If JaldetorIO.Directory.Exists(strIncrementalDirectory) Then
-                    arrIncrementals = JaldetorIO.Directory.GetDirectories(strIncrementalDirectory)
+                If DelimonIO.Directory.Exists(strIncrementalDirectory) Then
+                    arrIncrementals = DelimonIO.Directory.GetDirectories(strIncrementalDirectory)
                     If arrIncrementals.Length > 0 Then
                         Array.Sort(arrIncrementals)
                         For Each strRestorePoint_Incremental In arrIncrementals
@@ -629,11 +629,11 @@ Public Class BackupDir
                             ' set. They are taken from inside the archive folder and placed
                             ' among the current ones.
                             If Not strRestorePoint_Incremental.EndsWith(BackupDir.UNUSED_INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase) Then
-                                objRestorePoint.IncrementalPoints.Add(New RestorePoint With {.Name = JaldetorIO.Path.GetFileName(strRestorePoint_Incremental), .ParentName = objRestorePoint.Name, .Path = strRestorePoint_Incremental})
+                                objRestorePoint.IncrementalPoints.Add(New RestorePoint With {.Name = DelimonIO.Path.GetFileName(strRestorePoint_Incremental), .ParentName = objRestorePoint.Name, .Path = strRestorePoint_Incremental})
                             ElseIf boolAddUnusedIncrementals Then
-                                arrArchive_Incremental = JaldetorIO.Directory.GetDirectories(strRestorePoint_Incremental)
+                                arrArchive_Incremental = DelimonIO.Directory.GetDirectories(strRestorePoint_Incremental)
                                 For Each strArchive_Incremental In arrArchive_Incremental
-                                    objRestorePoint.IncrementalPoints.Add(New RestorePoint With {.Name = JaldetorIO.Path.GetFileName(strArchive_Incremental), .ParentName = objRestorePoint.Name, .Path = strArchive_Incremental})
+                                    objRestorePoint.IncrementalPoints.Add(New RestorePoint With {.Name = DelimonIO.Path.GetFileName(strArchive_Incremental), .ParentName = objRestorePoint.Name, .Path = strArchive_Incremental})
                                 Next
                             End If
                         Next
@@ -666,26 +666,26 @@ Public Class BackupDir
         intReturn = 0
         If Me.Incremental Then
             strIncrementalRoot = Me.GetIncrementalRoot(strTargetRoot)
-            strArchiveRoot = JaldetorIO.Path.Combine(strIncrementalRoot, BackupDir.UNUSED_INCREMENTAL_DIR_NAME)
+            strArchiveRoot = DelimonIO.Path.Combine(strIncrementalRoot, BackupDir.UNUSED_INCREMENTAL_DIR_NAME)
             boolBZip2 = Me.BZip2
             boolGZip = Me.GZip
-            If JaldetorIO.Directory.Exists(strIncrementalRoot) Then
-                arrDirectories = JaldetorIO.Directory.GetDirectories(strIncrementalRoot)
+            If DelimonIO.Directory.Exists(strIncrementalRoot) Then
+                arrDirectories = DelimonIO.Directory.GetDirectories(strIncrementalRoot)
                 Array.Sort(arrDirectories)
                 For intDir As Integer = 0 To arrDirectories.Length - 1
                     strDir = arrDirectories(intDir)
                     If Not strDir.EndsWith(BackupDir.UNUSED_INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase) AndAlso Me.IsUnusedIncremental(strDir, strDir, strTargetRoot, boolBZip2, boolGZip) Then
-                        If Not JaldetorIO.Directory.Exists(strArchiveRoot) Then
-                            JaldetorIO.Directory.CreateDirectory(strArchiveRoot)
+                        If Not DelimonIO.Directory.Exists(strArchiveRoot) Then
+                            DelimonIO.Directory.CreateDirectory(strArchiveRoot)
                         End If
                         Try
-                            strMoveTarget = JaldetorIO.Path.Combine(strArchiveRoot, JaldetorIO.Path.GetFileName(strDir))
+                            strMoveTarget = DelimonIO.Path.Combine(strArchiveRoot, DelimonIO.Path.GetFileName(strDir))
                             ' An existing archive folder of the same name is deleted only when
                             ' Common.HasFile returns False for it.
-                            If JaldetorIO.Directory.Exists(strMoveTarget) AndAlso Not Common.HasFile(strMoveTarget) Then
-                                JaldetorIO.Directory.Delete(strMoveTarget, True)
+                            If DelimonIO.Directory.Exists(strMoveTarget) AndAlso Not Common.HasFile(strMoveTarget) Then
+                                DelimonIO.Directory.Delete(strMoveTarget, True)
                             End If
-                            JaldetorIO.Directory.Move(strDir, JaldetorIO.Path.Combine(strArchiveRoot, JaldetorIO.Path.GetFileName(strDir)))
+                            DelimonIO.Directory.Move(strDir, DelimonIO.Path.Combine(strArchiveRoot, DelimonIO.Path.GetFileName(strDir)))
                             intReturn += 1
                             ' Moved files are no longer at their cached paths.
                             Me.ResetIncrementalFileList()
@@ -713,13 +713,13 @@ Public Class BackupDir
         Dim strRelativeFile As String
         Dim strLastBackupFile As String
         If boolReturn Then
-            arrDirectories = JaldetorIO.Directory.GetDirectories(strDir)
+            arrDirectories = DelimonIO.Directory.GetDirectories(strDir)
             For Each strSingleDirectory In arrDirectories
                 ' AndAlso skips the remaining recursion once a used subfolder has been found.
                 boolReturn = boolReturn AndAlso Me.IsUnusedIncremental(strSingleDirectory, strBackupRoot, strTargetRoot, boolBZip2, boolGZip)
             Next
             If boolReturn Then
-                arrFiles = JaldetorIO.Directory.GetFiles(strDir)
+                arrFiles = DelimonIO.Directory.GetFiles(strDir)
                 For Each strSingleFile In arrFiles
                     If Not strSingleFile.EndsWith(BackupDir.HASH_FILE_NAME, StringComparison.OrdinalIgnoreCase) Then
                         strOriginalFile = strSingleFile
@@ -821,22 +821,22 @@ Public Class BackupDir
             Dim strFile As String
             ' Math.Min keeps the root itself at the relative path "" instead of throwing.
             strRelativeDir = strDir.Substring(Math.Min(strDir.Length, Me.Path.Length + 1))
-            strOriginalDir = JaldetorIO.Path.Combine(strOriginalRoot, strRelativeDir)
+            strOriginalDir = DelimonIO.Path.Combine(strOriginalRoot, strRelativeDir)
             ' An intMax of zero or less returns nothing. Subfolders are searched before the
             ' files of this folder, so deeper hits fill the limit first.
             If lstFound.Count < intMax Then
-                arrDirs = JaldetorIO.Directory.GetDirectories(strDir)
+                arrDirs = DelimonIO.Directory.GetDirectories(strDir)
                 For Each strSubDir In arrDirs
                     ' Incremental sets are skipped, so only the full backup is searched.
                     If strSubDir.Length > 0 AndAlso Not strSubDir.EndsWith(BackupDir.INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase) Then
                         Me.SearchFiles(strSearch, strOriginalRoot, strSubDir, lstFound, intMax)
                     End If
                 Next
-                arrFiles = JaldetorIO.Directory.GetFiles(strDir)
+                arrFiles = DelimonIO.Directory.GetFiles(strDir)
                 For Each strFile In arrFiles
                     ' The search runs on the original path rebuilt under strOriginalRoot, not
                     ' on the backup path, ignoring case.
-                    If lstFound.Count < intMax AndAlso JaldetorIO.Path.Combine(strOriginalDir, JaldetorIO.Path.GetFileName(strFile)).IndexOf(strSearch, StringComparison.OrdinalIgnoreCase) > -1 AndAlso Not strFile.EndsWith(BackupDir.HASH_FILE_NAME, StringComparison.OrdinalIgnoreCase) Then
+                    If lstFound.Count < intMax AndAlso DelimonIO.Path.Combine(strOriginalDir, DelimonIO.Path.GetFileName(strFile)).IndexOf(strSearch, StringComparison.OrdinalIgnoreCase) > -1 AndAlso Not strFile.EndsWith(BackupDir.HASH_FILE_NAME, StringComparison.OrdinalIgnoreCase) Then
                         lstFound.Add(strFile)
                         If lstFound.Count >= intMax Then
                             Exit For

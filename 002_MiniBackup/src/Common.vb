@@ -125,7 +125,7 @@ Public Class Common
             strTargetRoot = GetTargetRoot(staStatus)
         End If
 
-        Return JaldetorIO.Path.Combine(strTargetRoot, "config.dat")
+        Return DelimonIO.Path.Combine(strTargetRoot, "config.dat")
 
     End Function
 
@@ -144,7 +144,7 @@ Public Class Common
             strTargetRoot = GetTargetRoot(staStatus)
         End If
 
-        Return JaldetorIO.Path.Combine(strTargetRoot, "lock.dat")
+        Return DelimonIO.Path.Combine(strTargetRoot, "lock.dat")
 
     End Function
 
@@ -159,13 +159,13 @@ Public Class Common
         ' A file next to the executable takes precedence. Otherwise the path under the roaming
         ' application data folder is returned even if no file exists there, and the caller checks
         ' for existence.
-        Dim strFile As String = JaldetorIO.Path.Combine(My.Application.Info.DirectoryPath, "backupdir.dat")
+        Dim strFile As String = DelimonIO.Path.Combine(My.Application.Info.DirectoryPath, "backupdir.dat")
         Dim strApplicationData As String
 
-        If Not JaldetorIO.File.Exists(strFile) Then
+        If Not DelimonIO.File.Exists(strFile) Then
             strApplicationData = My.Application.Info.CompanyName + " " + My.Application.Info.ProductName
-            strApplicationData = JaldetorIO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), strApplicationData)
-            strFile = JaldetorIO.Path.Combine(strApplicationData, "backupdir.dat")
+            strApplicationData = DelimonIO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), strApplicationData)
+            strFile = DelimonIO.Path.Combine(strApplicationData, "backupdir.dat")
         End If
 
         Return strFile
@@ -188,13 +188,13 @@ Public Class Common
         Dim strConfigFile As String = GetConfigFile(strTargetRoot, staStatus)
         Dim lstSources As New List(Of BackupDir)
 
-        If JaldetorIO.Directory.Exists(strTargetRoot) Then
+        If DelimonIO.Directory.Exists(strTargetRoot) Then
             ' If GetTargetRoot reported an error, nothing is read and the empty list is returned
             ' with that error.
             If staStatus Is Nothing OrElse Not staStatus.IsError Then
-                If JaldetorIO.File.Exists(strConfigFile) Then
+                If DelimonIO.File.Exists(strConfigFile) Then
                     Try
-                        strLines = JaldetorIO.File.ReadAllLines(strConfigFile, System.Text.Encoding.UTF8)
+                        strLines = DelimonIO.File.ReadAllLines(strConfigFile, System.Text.Encoding.UTF8)
                     Catch ex As Exception
                         staStatus = New Status(Status.StatusEnum.Error, String.Format("Fehler beim Öffnen der Konfigurationsdatei ""{0}"":{1}{2}", strConfigFile, vbCrLf, ex.Message))
                     End Try
@@ -250,7 +250,7 @@ Public Class Common
         Next
 
         ' Schreiben.
-        JaldetorIO.File.WriteAllLines(strConfigFile, lstLines.ToArray(), System.Text.Encoding.UTF8)
+        DelimonIO.File.WriteAllLines(strConfigFile, lstLines.ToArray(), System.Text.Encoding.UTF8)
 
         Return boolTargetRemoved
 
@@ -265,24 +265,24 @@ Public Class Common
     Public Shared Function GetTargetRoot(Optional ByRef staStatus As Status = Nothing) As String
         Dim strTargetRedirectorFile As String = GetTargetRedirectorFile()
         Dim strTargetDirectoryName As String = "MiniBackup Sicherungen"
-        Dim strTarget As String = JaldetorIO.Path.Combine(My.Application.Info.DirectoryPath, strTargetDirectoryName)
+        Dim strTarget As String = DelimonIO.Path.Combine(My.Application.Info.DirectoryPath, strTargetDirectoryName)
 
         Try
 
             ' An empty redirector file counts as absent. Only its first line is used, untrimmed.
-            If JaldetorIO.File.Exists(strTargetRedirectorFile) AndAlso (New JaldetorIO.FileInfo(strTargetRedirectorFile)).Length > 0 Then
-                strTarget = JaldetorIO.File.ReadAllLines(strTargetRedirectorFile, System.Text.Encoding.UTF8)(0)
+            If DelimonIO.File.Exists(strTargetRedirectorFile) AndAlso (New DelimonIO.FileInfo(strTargetRedirectorFile)).Length > 0 Then
+                strTarget = DelimonIO.File.ReadAllLines(strTargetRedirectorFile, System.Text.Encoding.UTF8)(0)
             Else
                 Dim strTarget2 = strTarget
                 ' The default folder next to the executable is kept only if writable. The My
                 ' Documents fallback is not tested here, only later at the final check.
                 If Not CanWrite(strTarget2) Then
-                    strTarget = JaldetorIO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), strTargetDirectoryName)
+                    strTarget = DelimonIO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), strTargetDirectoryName)
                 End If
             End If
 
-            If Not JaldetorIO.Directory.Exists(strTarget) Then
-                JaldetorIO.Directory.CreateDirectory(strTarget)
+            If Not DelimonIO.Directory.Exists(strTarget) Then
+                DelimonIO.Directory.CreateDirectory(strTarget)
             End If
 
         Catch ex As Exception
@@ -309,21 +309,21 @@ Public Class Common
     Public Shared Function CanWrite(strDirectory As String, Optional ByRef staReturn_Status As Status = Nothing) As Boolean
         ' A file with this fixed name in the tested folder is overwritten and then deleted.
         Dim strTempName As String = "minibackup_writetest.tmp"
-        Dim strFullTemp As String = JaldetorIO.Path.Combine(strDirectory, strTempName)
+        Dim strFullTemp As String = DelimonIO.Path.Combine(strDirectory, strTempName)
 
         Try
 
             ' Walks up to the nearest existing ancestor, stopping at the path root. This tests the
             ' folder where a missing directory would be created, so a target that does not exist
             ' yet can still pass.
-            While Not JaldetorIO.Directory.Exists(strDirectory) AndAlso strDirectory <> System.IO.Path.GetPathRoot(strDirectory)
-                strDirectory = JaldetorIO.Path.GetDirectoryName(strDirectory)
-                strFullTemp = JaldetorIO.Path.Combine(strDirectory, strTempName)
+            While Not DelimonIO.Directory.Exists(strDirectory) AndAlso strDirectory <> System.IO.Path.GetPathRoot(strDirectory)
+                strDirectory = DelimonIO.Path.GetDirectoryName(strDirectory)
+                strFullTemp = DelimonIO.Path.Combine(strDirectory, strTempName)
             End While
 
             ' Writing and deleting must both succeed. The content itself does not matter.
-            JaldetorIO.File.WriteAllText(strFullTemp, ":)")
-            JaldetorIO.File.Delete(strFullTemp)
+            DelimonIO.File.WriteAllText(strFullTemp, ":)")
+            DelimonIO.File.Delete(strFullTemp)
 
         Catch ex As Exception
             ' The temp file name is removed so the message refers only to the directory.
@@ -384,14 +384,14 @@ Public Class Common
     ''' <remarks></remarks>
     Public Shared Function IsDeletedMarker(strFile As String) As Boolean
 
-        Dim fifFile As New JaldetorIO.FileInfo(strFile)
+        Dim fifFile As New DelimonIO.FileInfo(strFile)
         Dim boolIsMarker As Boolean = False
 
         ' The marker text is 32 characters, so a file of any other size cannot be a marker and is
         ' never read. This keeps large backup files from being loaded just to compare them.
         If fifFile.Length = ("Priterex MiniBackup Loeschmarker").Length Then
             ' Kann eine Löschmarkierung sein. Inhalt prüfen.
-            If JaldetorIO.File.ReadAllText(strFile, System.Text.Encoding.ASCII).Equals("Priterex MiniBackup Loeschmarker", StringComparison.OrdinalIgnoreCase) Then
+            If DelimonIO.File.ReadAllText(strFile, System.Text.Encoding.ASCII).Equals("Priterex MiniBackup Loeschmarker", StringComparison.OrdinalIgnoreCase) Then
                 ' OK, ist eine Löschmarkierung.
                 boolIsMarker = True
             End If
@@ -411,15 +411,15 @@ Public Class Common
         Dim boolReturn As Boolean = False
 
         ' True as soon as any file exists at any depth. A missing directory gives False.
-        If JaldetorIO.Directory.Exists(strDir) Then
+        If DelimonIO.Directory.Exists(strDir) Then
             ' Das Verzeichnis kann überhaupt existieren, aber nach Prüfen
             ' der Ausschlüsse leer sein.
 
-            If JaldetorIO.Directory.GetFiles(strDir, "*.*", Delimon.Win32.IO.SearchOption.AllDirectories, Nothing, False).Count > 0 Then
+            If DelimonIO.Directory.GetFiles(strDir, "*.*", DelimonIO.SearchOption.AllDirectories, Nothing, False).Count > 0 Then
                 boolReturn = True
             Else
                 ' In den Unterverzeichnissen suchen.
-                For Each strSubDir As String In JaldetorIO.Directory.GetDirectories(strDir)
+                For Each strSubDir As String In DelimonIO.Directory.GetDirectories(strDir)
                     boolReturn = HasFile(strSubDir)
                     If boolReturn Then
                         Exit For
@@ -603,14 +603,14 @@ Public Class Common
     Public Shared Function GetHashes(strDir As String) As Dictionary(Of String, String)
         Dim dicTemp As New Dictionary(Of String, String)
         ' The file name must match the one in SetHashes.
-        Dim strDat As String = JaldetorIO.Path.Combine(strDir, ".Priterex_MiniBackup_Prüfsummen.dat")
+        Dim strDat As String = DelimonIO.Path.Combine(strDir, ".Priterex_MiniBackup_Prüfsummen.dat")
         Dim strLines As String()
         Dim strName As String
         Dim strHash As String
 
-        If JaldetorIO.File.Exists(strDat) Then
+        If DelimonIO.File.Exists(strDat) Then
 
-            strLines = JaldetorIO.File.ReadAllLines(strDat, System.Text.Encoding.UTF8)
+            strLines = DelimonIO.File.ReadAllLines(strDat, System.Text.Encoding.UTF8)
             For Each strLine As String In strLines
                 ' Expected line: 32 hex characters, one space, then the name, e.g. "0a1b...ff
                 ' Ordner\a.txt". The name is everything after index 33, so it may contain spaces.
@@ -639,7 +639,7 @@ Public Class Common
     ''' <remarks></remarks>
     Public Shared Function SetHashes(strDir As String, dicHashes As Dictionary(Of String, String), Optional ByRef staReturn_Status As Status = Nothing) As Boolean
         Dim sbbBuilder As New System.Text.StringBuilder
-        Dim strDat As String = JaldetorIO.Path.Combine(strDir, ".Priterex_MiniBackup_Prüfsummen.dat")
+        Dim strDat As String = DelimonIO.Path.Combine(strDir, ".Priterex_MiniBackup_Prüfsummen.dat")
 
         For Each strKey As String In dicHashes.Keys
             ' Must match the layout parsed by GetHashes. A hash that is not exactly 32 characters
@@ -649,7 +649,7 @@ Public Class Common
 
         Try
             ' The whole checksum file is replaced, so entries missing from dicHashes are lost.
-            JaldetorIO.File.WriteAllText(strDat, sbbBuilder.ToString(), System.Text.Encoding.UTF8)
+            DelimonIO.File.WriteAllText(strDat, sbbBuilder.ToString(), System.Text.Encoding.UTF8)
         Catch ex As Exception
             staReturn_Status = New Status(Status.StatusEnum.Error, String.Format("Die Pfüfsummendatei kann nicht gespeichert werden:{0}{1}", vbCrLf, ex.Message))
         End Try
@@ -727,25 +727,25 @@ Public Class Common
                                 If Not boolPart AndAlso strLocal.Length > 0 Then
                                     ' Wir haben die tatsächliche Datei-Lokalisation schon, nur
                                     ' Eintragen, falls vorhanden.
-                                    Dim strCheckFile As String = JaldetorIO.Path.Combine(rpBackupDir.Path, strLocal)
+                                    Dim strCheckFile As String = DelimonIO.Path.Combine(rpBackupDir.Path, strLocal)
                                     Dim fi As FileBackup = Nothing
 
                                     ' The first existing candidate wins: the plain file, then
                                     ' .bz2, then .gz, then the renamed deleted variants. A
                                     ' ".Im_Quellverzeichnis_gelöscht" file without a suffix counts
                                     ' only when it holds real content rather than the marker text.
-                                    If JaldetorIO.File.Exists(strCheckFile) Then
+                                    If DelimonIO.File.Exists(strCheckFile) Then
                                         ' Einfach eintragen.
                                         fi = New FileBackup() With {.Path = strCheckFile}
-                                    ElseIf bdr.BZip2 AndAlso JaldetorIO.File.Exists(strCheckFile + ".bz2") Then
+                                    ElseIf bdr.BZip2 AndAlso DelimonIO.File.Exists(strCheckFile + ".bz2") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".bz2"}
-                                    ElseIf bdr.GZip AndAlso JaldetorIO.File.Exists(strCheckFile + ".gz") Then
+                                    ElseIf bdr.GZip AndAlso DelimonIO.File.Exists(strCheckFile + ".gz") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".gz"}
-                                    ElseIf JaldetorIO.File.Exists(strCheckFile + ".Im_Quellverzeichnis_gelöscht") AndAlso Not IsDeletedMarker(strCheckFile + ".Im_Quellverzeichnis_gelöscht") Then
+                                    ElseIf DelimonIO.File.Exists(strCheckFile + ".Im_Quellverzeichnis_gelöscht") AndAlso Not IsDeletedMarker(strCheckFile + ".Im_Quellverzeichnis_gelöscht") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".Im_Quellverzeichnis_gelöscht"}
-                                    ElseIf bdr.BZip2 AndAlso JaldetorIO.File.Exists(strCheckFile + ".bz2.Im_Quellverzeichnis_gelöscht") Then
+                                    ElseIf bdr.BZip2 AndAlso DelimonIO.File.Exists(strCheckFile + ".bz2.Im_Quellverzeichnis_gelöscht") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".bz2.Im_Quellverzeichnis_gelöscht"}
-                                    ElseIf bdr.GZip AndAlso JaldetorIO.File.Exists(strCheckFile + ".gz.Im_Quellverzeichnis_gelöscht") Then
+                                    ElseIf bdr.GZip AndAlso DelimonIO.File.Exists(strCheckFile + ".gz.Im_Quellverzeichnis_gelöscht") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".gz.Im_Quellverzeichnis_gelöscht"}
                                     End If
 

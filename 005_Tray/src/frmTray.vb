@@ -16,7 +16,7 @@ Public Class frmTray
     ''' Checked once when the form is built, so a Search.exe that appears later does not enable the
     ''' hand cursor.
     ''' </summary>
-    Private _boolCanSearch As Boolean = JaldetorIO.File.Exists(Path_Search)
+    Private _boolCanSearch As Boolean = DelimonIO.File.Exists(Path_Search)
     Private _datLastBackup As Date, _datLastBackupStart As Date, _datPrevBackupStart As Date, _datFileCopyStart As Date
     Private _strLastFile As String = ""
     ''' <summary>
@@ -49,17 +49,17 @@ Public Class frmTray
 
     Private ReadOnly Property Path_Search As String
         Get
-            Return JaldetorIO.Path.Combine(My.Application.Info.DirectoryPath, "Search.exe")
+            Return DelimonIO.Path.Combine(My.Application.Info.DirectoryPath, "Search.exe")
         End Get
     End Property
     Private ReadOnly Property Path_MiniBackup As String
         Get
-            Return JaldetorIO.Path.Combine(My.Application.Info.DirectoryPath, "MiniBackup.exe")
+            Return DelimonIO.Path.Combine(My.Application.Info.DirectoryPath, "MiniBackup.exe")
         End Get
     End Property
     Private ReadOnly Property Path_GUI As String
         Get
-            Return JaldetorIO.Path.Combine(My.Application.Info.DirectoryPath, "Config.exe")
+            Return DelimonIO.Path.Combine(My.Application.Info.DirectoryPath, "Config.exe")
         End Get
     End Property
 
@@ -109,7 +109,7 @@ Public Class frmTray
         Dim intInterval As Integer, intWindowState As Integer = CInt(Me.WindowState)
         ' An empty target root counts as present, so only a configured but unreachable root
         ' switches to the 15-second retry.
-        Dim boolTargetMissing As Boolean = (strTargetRoot.Length > 0 AndAlso Not JaldetorIO.Directory.Exists(strTargetRoot))
+        Dim boolTargetMissing As Boolean = (strTargetRoot.Length > 0 AndAlso Not DelimonIO.Directory.Exists(strTargetRoot))
         If Not Integer.TryParse(GetSetting("MiniBackup", "Tray", "Interval", INTERVAL_DEFAULT.ToString), intInterval) Then intInterval = INTERVAL_DEFAULT
         ' The stored value must parse and be at least 2. Otherwise it falls back to 10 minutes.
         If intInterval < 2 Then intInterval = INTERVAL_DEFAULT
@@ -124,11 +124,11 @@ Public Class frmTray
         If intWindowState = FormWindowState.Minimized Then Me.BeginInvoke(Sub() Me.WindowState = FormWindowState.Minimized)
 
         'Prüfen, ob die Programme überhaupt da sind:
-        If Not JaldetorIO.File.Exists(Path_MiniBackup) Then
+        If Not DelimonIO.File.Exists(Path_MiniBackup) Then
             btnStart.Enabled = False
             MsgBox("Es können keine Sicherungen durchgeführt werden, da das Backupprogramm """ & "MiniBackup.exe"" nicht in """ & My.Application.Info.DirectoryPath & """gefunden wurde.", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "MiniBackup")
         End If
-        If Not JaldetorIO.File.Exists(Path_GUI) Then btnConfig.Enabled = False
+        If Not DelimonIO.File.Exists(Path_GUI) Then btnConfig.Enabled = False
 
         'Priorität runtersetzen, weil dieses Programm eh kaum Last erzeugt:
         Process.GetCurrentProcess.PriorityClass = ProcessPriorityClass.Idle
@@ -694,7 +694,7 @@ Public Class frmTray
             Invoke(New Backup.DlgSummaryEvent(AddressOf _bckBackup_Finished), sumSummary)
         Else
 
-            btnConfig.Enabled = JaldetorIO.File.Exists(Path_GUI)
+            btnConfig.Enabled = DelimonIO.File.Exists(Path_GUI)
             btnStart.Text = "Sicherung jetzt starten"
             gpbStatus.Text = "Ergebnis der letzten Sicherung"
             gpbFileProgress.Visible = False
@@ -782,7 +782,7 @@ Public Class frmTray
                 If Not bdrDir.RemovableDrive AndAlso Not _dicFSWatchers.ContainsKey(strQuellPfad) Then
                     'Monitor für Änderungen anlegen:
                     Try
-                        If JaldetorIO.Directory.Exists(strQuellPfad) Then
+                        If DelimonIO.Directory.Exists(strQuellPfad) Then
 
                             _dicFSWatchers(strQuellPfad) = New FileSystemWatcher(strQuellPfad) With {
                                 .IncludeSubdirectories = bdrDir.Recursive,
