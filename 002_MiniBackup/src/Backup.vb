@@ -101,11 +101,11 @@ Public Class Backup
         AddHandler DirSkipped, AddressOf EVENT_DirSkipped
         AddHandler DirStarted, AddressOf EVENT_DirStarted
         AddHandler [Error], AddressOf EVENT_Error
-        AddHandler [FileCopied], AddressOf EVENT_FileCopied
-        AddHandler [FileDeleted], AddressOf EVENT_FileDeleted
-        AddHandler [FileSkipped], AddressOf EVENT_FileSkipped
-        AddHandler [Started], AddressOf EVENT_Started
-        AddHandler [Warning], AddressOf EVENT_Warning
+        AddHandler FileCopied, AddressOf EVENT_FileCopied
+        AddHandler FileDeleted, AddressOf EVENT_FileDeleted
+        AddHandler FileSkipped, AddressOf EVENT_FileSkipped
+        AddHandler Started, AddressOf EVENT_Started
+        AddHandler Warning, AddressOf EVENT_Warning
     End Sub
 
 #End Region
@@ -203,7 +203,7 @@ Public Class Backup
 
                                         For Each strDir As String In strDirs
 
-                                            If Not strDir.EndsWith(".Archiv", StringComparison.OrdinalIgnoreCase) Then
+                                            If Not strDir.EndsWith(BackupDir.UNUSED_INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase) Then
                                                 MarkDeleted(dirSource, strDir, dirSource.Path, strTargetRoot, staStatus, False)
                                             End If
 
@@ -329,7 +329,7 @@ Public Class Backup
         End If
 
         If staReturn_Status.IsWarning Then
-            RaiseEvent [Warning](staReturn_Status)
+            RaiseEvent Warning(staReturn_Status)
         End If
 
         ' Every call consumes the status: after reporting, the caller's variable is replaced by a
@@ -547,7 +547,7 @@ Public Class Backup
 
                             'Wenn die Datei als gelöscht markiert wurde, die Markierung beseitigen
                             If Not boolIncremental AndAlso _
-                                dicExist.ContainsKey((filTarget.FullName & ".Im_Quellverzeichnis_gelöscht").ToLower) Then
+                                dicExist.ContainsKey((filTarget.FullName & BackupDir.DELETED_SUFFIX).ToLower) Then
 
                                 ' In full or mirror mode, a file that was earlier marked deleted
                                 ' is renamed back before Check runs, so Check sees the existing
@@ -555,7 +555,7 @@ Public Class Backup
                                 ' folder for this lookup.
                                 Try
 
-                                    DelimonIO.File.Move(filTarget.FullName & ".Im_Quellverzeichnis_gelöscht", filTarget.FullName)
+                                    DelimonIO.File.Move(filTarget.FullName & BackupDir.DELETED_SUFFIX, filTarget.FullName)
 
                                 Catch ex As Exception
 
@@ -1024,7 +1024,7 @@ Public Class Backup
                     For Each strDir As String In DelimonIO.Directory.GetDirectories(strBackupDir)
 
                         ' The incremental backups folder is never walked from here.
-                        If Not DelimonIO.Path.GetFileName(strDir).Equals(".Inkrementelle Sicherungen", StringComparison.OrdinalIgnoreCase) Then
+                        If Not DelimonIO.Path.GetFileName(strDir).Equals(BackupDir.INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase) Then
 
                             Dim strTargetSubdir As String = DelimonIO.Path.Combine(strTargetDir, DelimonIO.Path.GetFileName(strDir))
                             ' A missing source subfolder marks everything below it as deleted.
@@ -1075,11 +1075,11 @@ Public Class Backup
 
                         ' The checksum list is recognized only when MD5 is on; otherwise it is
                         ' treated like any other file.
-                        If boolMD5 AndAlso strFile.EndsWith(".Priterex_MiniBackup_Prüfsummen.dat", StringComparison.OrdinalIgnoreCase) Then
+                        If boolMD5 AndAlso strFile.EndsWith(BackupDir.HASH_FILE_NAME, StringComparison.OrdinalIgnoreCase) Then
 
                             'Prüfsummendatei
 
-                        ElseIf strFile.EndsWith(".Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
+                        ElseIf strFile.EndsWith(BackupDir.DELETED_SUFFIX, StringComparison.OrdinalIgnoreCase) Then
 
                             'Bereits gelöscht
                             _sumSummary.AddDeleted()
@@ -1121,17 +1121,17 @@ Public Class Backup
                                     ' the latest backup of that name is already a marker.
                                     Dim strLatestBackup As String = bdrDir.GetLatestBackup(strTargetRoot, strFullRelativePath)
 
-                                    If Not strLatestBackup.EndsWith(".Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
+                                    If Not strLatestBackup.EndsWith(BackupDir.DELETED_SUFFIX, StringComparison.OrdinalIgnoreCase) Then
 
                                         Dim strIncrementalDeleteMarker As String = DelimonIO.Path.Combine(bdrDir.GetIncrementalDir(strTargetRoot, _sumSummary.Date_Start), strFullRelativePath_Source)
                                         Dim strIncrementalDeleteMarkerDir As String = DelimonIO.Path.GetDirectoryName(strIncrementalDeleteMarker)
-                                        Dim strIncrementalDeleteMarkerFile As String = strIncrementalDeleteMarker & ".Im_Quellverzeichnis_gelöscht"
+                                        Dim strIncrementalDeleteMarkerFile As String = strIncrementalDeleteMarker & BackupDir.DELETED_SUFFIX
 
                                         If Not DelimonIO.Directory.Exists(strIncrementalDeleteMarkerDir) Then
                                             DelimonIO.Directory.CreateDirectory(strIncrementalDeleteMarkerDir)
                                         End If
 
-                                        DelimonIO.File.WriteAllText(strIncrementalDeleteMarkerFile, "Priterex MiniBackup Loeschmarker", System.Text.Encoding.ASCII)
+                                        DelimonIO.File.WriteAllText(strIncrementalDeleteMarkerFile, BackupDir.DELETED_MARKER_CONTENT, System.Text.Encoding.ASCII)
                                         boolDeleted = True
 
                                     End If
@@ -1140,7 +1140,7 @@ Public Class Backup
 
                                     ' Full or mirror mode renames the backup in place. RunBackup
                                     ' renames it back if the source file returns.
-                                    DelimonIO.File.Move(strFile, strFile & ".Im_Quellverzeichnis_gelöscht")
+                                    DelimonIO.File.Move(strFile, strFile & BackupDir.DELETED_SUFFIX)
                                     boolDeleted = True
 
                                 End If

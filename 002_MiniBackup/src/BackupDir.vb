@@ -51,7 +51,7 @@ Public Class BackupDir
     ''' <summary>
     ''' Minute precision means two runs in the same minute share one set folder.
     ''' </summary>
-    Private Const FORMAT_INREMENTAL_DIR As String = "yyyy-MM-dd, HH-mm"
+    Private Const FORMAT_INCREMENTAL_DIR As String = "yyyy-MM-dd, HH-mm"
 
 
     Public Property Recursive As Boolean
@@ -255,7 +255,7 @@ Public Class BackupDir
     ''' </summary>
     Public Sub New(strParse As String)
         Dim strPart As String()
-        strPart = strParse.Split(Chr(9))
+        strPart = strParse.Split(ControlChars.Tab)
         If strPart.Length = 1 Then
             Me._strPath = strPart(0)
         ElseIf strPart.Length >= 2 Then
@@ -363,13 +363,13 @@ Public Class BackupDir
                     sbReturn.Append("s")
             End Select
         Next
-        sbReturn.Append(Chr(9))
+        sbReturn.Append(vbTab)
         sbReturn.Append(Me.Path)
-        sbReturn.Append(Chr(9))
+        sbReturn.Append(vbTab)
         sbReturn.Append(Me.Alias)
-        sbReturn.Append(Chr(9))
+        sbReturn.Append(vbTab)
         sbReturn.Append(String.Join("|", Me.Include.ToArray))
-        sbReturn.Append(Chr(9))
+        sbReturn.Append(vbTab)
         sbReturn.Append(String.Join("|", Me.Ignore.ToArray))
         Return sbReturn.ToString
     End Function
@@ -383,7 +383,7 @@ Public Class BackupDir
     End Function
     Public Function GetBackupDir(strTargetRoot As String, Optional boolHistoryRoot As Boolean = False, Optional boolKeepIncremental As Boolean = False) As String
         Dim strReturn As String
-        Dim arrMessure As String()
+        Dim arrPathParts As String()
         Dim datMonday As Date
         Dim intWeekOfYear As Integer
         strReturn = strTargetRoot
@@ -393,8 +393,8 @@ Public Class BackupDir
             ' Without an alias, every drive and folder part becomes its own level. For
             ' example, "C:\Daten\Fotos" under root "E:\Backup" gives
             ' "E:\Backup\C\Daten\Fotos".
-            arrMessure = Me.Path.Split({CChar(":"), CChar("/"), CChar("\")})
-            For Each strDirPart As String In arrMessure
+            arrPathParts = Me.Path.Split({":"c, "/"c, "\"c})
+            For Each strDirPart As String In arrPathParts
                 If strDirPart.Length > 0 Then
                     strReturn = DelimonIO.Path.Combine(strReturn, strDirPart)
                 End If
@@ -405,7 +405,7 @@ Public Class BackupDir
         If Not boolHistoryRoot Then
             If Me.History_Week Then
                 ' Steps back to this week's Monday; Sunday (DayOfWeek 0) goes back 6 days.
-                datMonday = Now.AddDays(-If(Now.DayOfWeek = 0, 6, Now.DayOfWeek - 1))
+                datMonday = Now.AddDays(-If(Now.DayOfWeek = DayOfWeek.Sunday, 6, Now.DayOfWeek - 1))
                 intWeekOfYear = Threading.Thread.CurrentThread.CurrentCulture.Calendar.GetWeekOfYear(datMonday, Globalization.CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday)
                 ' The year is taken from the Monday, so a week spanning New Year gets the
                 ' Monday's year. The week number is padded to two digits, as in "KW 07".
@@ -431,7 +431,7 @@ Public Class BackupDir
     Public Function GetIncrementalDir(strTargetRoot As String, Optional datDate As Date = Nothing) As String
         Dim strReturn As String
         Dim strFormat As String
-        strFormat = BackupDir.FORMAT_INREMENTAL_DIR
+        strFormat = BackupDir.FORMAT_INCREMENTAL_DIR
         ' A Date cannot be null, so the default value (Nothing) stands for "now".
         If datDate = Nothing Then
             datDate = Now

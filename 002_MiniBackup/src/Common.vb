@@ -82,7 +82,7 @@ Public Class Common
             Get
                 ' Concatenating with "" turns an unset Nothing into "", so IsIncremental can read
                 ' Length without a null check.
-                Return ((_strIncrementalBackup) + "")
+                Return _strIncrementalBackup + ""
             End Get
         End Property
 
@@ -273,10 +273,9 @@ Public Class Common
             If DelimonIO.File.Exists(strTargetRedirectorFile) AndAlso (New DelimonIO.FileInfo(strTargetRedirectorFile)).Length > 0 Then
                 strTarget = DelimonIO.File.ReadAllLines(strTargetRedirectorFile, System.Text.Encoding.UTF8)(0)
             Else
-                Dim strTarget2 = strTarget
                 ' The default folder next to the executable is kept only if writable. The My
                 ' Documents fallback is not tested here, only later at the final check.
-                If Not CanWrite(strTarget2) Then
+                If Not CanWrite(strTarget) Then
                     strTarget = DelimonIO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), strTargetDirectoryName)
                 End If
             End If
@@ -356,15 +355,15 @@ Public Class Common
             Dim strDriveLetter As String = strPath.Substring(0, strPath.IndexOf(System.IO.Path.VolumeSeparatorChar))
             ' Matches the first drive whose root starts with the text before the colon, e.g. "C"
             ' matches "C:\".
-            Dim strDriveInfo As System.IO.DriveInfo = My.Computer.FileSystem.Drives.FirstOrDefault(Function(Item) Item.RootDirectory.FullName.StartsWith(strDriveLetter, StringComparison.OrdinalIgnoreCase))
+            Dim drvTarget As System.IO.DriveInfo = My.Computer.FileSystem.Drives.FirstOrDefault(Function(Item) Item.RootDirectory.FullName.StartsWith(strDriveLetter, StringComparison.OrdinalIgnoreCase))
             ' Puffer (10 MB)
-            Dim lngBuffer As Double = 10 * 1024 * 1024
+            Dim lngBuffer As Long = 10 * 1024 * 1024
 
-            If strDriveInfo IsNot Nothing Then
+            If drvTarget IsNot Nothing Then
                 ' Strictly more than 10 MB (10,485,760 bytes) must remain. For example, 100 MB
                 ' free minus a 95 MB file leaves 5 MB, which gives False. An unknown drive also
                 ' gives False.
-                boolOK = (strDriveInfo.AvailableFreeSpace - lngFileSize > lngBuffer)
+                boolOK = (drvTarget.AvailableFreeSpace - lngFileSize > lngBuffer)
             End If
 
         End If
@@ -389,9 +388,9 @@ Public Class Common
 
         ' The marker text is 32 characters, so a file of any other size cannot be a marker and is
         ' never read. This keeps large backup files from being loaded just to compare them.
-        If fifFile.Length = ("Priterex MiniBackup Loeschmarker").Length Then
+        If fifFile.Length = BackupDir.DELETED_MARKER_CONTENT.Length Then
             ' Kann eine Löschmarkierung sein. Inhalt prüfen.
-            If DelimonIO.File.ReadAllText(strFile, System.Text.Encoding.ASCII).Equals("Priterex MiniBackup Loeschmarker", StringComparison.OrdinalIgnoreCase) Then
+            If DelimonIO.File.ReadAllText(strFile, System.Text.Encoding.ASCII).Equals(BackupDir.DELETED_MARKER_CONTENT, StringComparison.OrdinalIgnoreCase) Then
                 ' OK, ist eine Löschmarkierung.
                 boolIsMarker = True
             End If
@@ -508,8 +507,7 @@ Public Class Common
         Dim bytHash() As Byte = MD5.ComputeHash(stmStream)
         MD5.Dispose()
 
-        Dim strHex As String = BytesToHex(bytHash)
-        Return strHex
+        Return BytesToHex(bytHash)
 
     End Function
 
@@ -603,7 +601,7 @@ Public Class Common
     Public Shared Function GetHashes(strDir As String) As Dictionary(Of String, String)
         Dim dicTemp As New Dictionary(Of String, String)
         ' The file name must match the one in SetHashes.
-        Dim strDat As String = DelimonIO.Path.Combine(strDir, ".Priterex_MiniBackup_Prüfsummen.dat")
+        Dim strDat As String = DelimonIO.Path.Combine(strDir, BackupDir.HASH_FILE_NAME)
         Dim strLines As String()
         Dim strName As String
         Dim strHash As String
@@ -639,7 +637,7 @@ Public Class Common
     ''' <remarks></remarks>
     Public Shared Function SetHashes(strDir As String, dicHashes As Dictionary(Of String, String), Optional ByRef staReturn_Status As Status = Nothing) As Boolean
         Dim sbbBuilder As New System.Text.StringBuilder
-        Dim strDat As String = DelimonIO.Path.Combine(strDir, ".Priterex_MiniBackup_Prüfsummen.dat")
+        Dim strDat As String = DelimonIO.Path.Combine(strDir, BackupDir.HASH_FILE_NAME)
 
         For Each strKey As String In dicHashes.Keys
             ' Must match the layout parsed by GetHashes. A hash that is not exactly 32 characters
@@ -741,12 +739,12 @@ Public Class Common
                                         fi = New FileBackup() With {.Path = strCheckFile + ".bz2"}
                                     ElseIf bdr.GZip AndAlso DelimonIO.File.Exists(strCheckFile + ".gz") Then
                                         fi = New FileBackup() With {.Path = strCheckFile + ".gz"}
-                                    ElseIf DelimonIO.File.Exists(strCheckFile + ".Im_Quellverzeichnis_gelöscht") AndAlso Not IsDeletedMarker(strCheckFile + ".Im_Quellverzeichnis_gelöscht") Then
-                                        fi = New FileBackup() With {.Path = strCheckFile + ".Im_Quellverzeichnis_gelöscht"}
-                                    ElseIf bdr.BZip2 AndAlso DelimonIO.File.Exists(strCheckFile + ".bz2.Im_Quellverzeichnis_gelöscht") Then
-                                        fi = New FileBackup() With {.Path = strCheckFile + ".bz2.Im_Quellverzeichnis_gelöscht"}
-                                    ElseIf bdr.GZip AndAlso DelimonIO.File.Exists(strCheckFile + ".gz.Im_Quellverzeichnis_gelöscht") Then
-                                        fi = New FileBackup() With {.Path = strCheckFile + ".gz.Im_Quellverzeichnis_gelöscht"}
+                                    ElseIf DelimonIO.File.Exists(strCheckFile + BackupDir.DELETED_SUFFIX) AndAlso Not IsDeletedMarker(strCheckFile + BackupDir.DELETED_SUFFIX) Then
+                                        fi = New FileBackup() With {.Path = strCheckFile + BackupDir.DELETED_SUFFIX}
+                                    ElseIf bdr.BZip2 AndAlso DelimonIO.File.Exists(strCheckFile + ".bz2" + BackupDir.DELETED_SUFFIX) Then
+                                        fi = New FileBackup() With {.Path = strCheckFile + ".bz2" + BackupDir.DELETED_SUFFIX}
+                                    ElseIf bdr.GZip AndAlso DelimonIO.File.Exists(strCheckFile + ".gz" + BackupDir.DELETED_SUFFIX) Then
+                                        fi = New FileBackup() With {.Path = strCheckFile + ".gz" + BackupDir.DELETED_SUFFIX}
                                     End If
 
                                     If Not fi Is Nothing Then
@@ -786,7 +784,7 @@ Public Class Common
                                             ' points. A marker there is skipped, while a renamed
                                             ' file with real content is listed as an older
                                             ' version.
-                                            If strOriginalPath.EndsWith(".Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
+                                            If strOriginalPath.EndsWith(BackupDir.DELETED_SUFFIX, StringComparison.OrdinalIgnoreCase) Then
                                                 boolContinue = Not IsDeletedMarker(strOriginalPath)
                                             End If
                                         Else
@@ -801,8 +799,8 @@ Public Class Common
                                             lstFiles.Add(fi)
 
                                             ' Endung auch entfernen.
-                                            If strOriginal.EndsWith(".Im_Quellverzeichnis_gelöscht") Then
-                                                strOriginal = strOriginal.Substring(0, strOriginal.Length - ".Im_Quellverzeichnis_gelöscht".Length)
+                                            If strOriginal.EndsWith(BackupDir.DELETED_SUFFIX) Then
+                                                strOriginal = strOriginal.Substring(0, strOriginal.Length - BackupDir.DELETED_SUFFIX.Length)
                                             End If
                                             ' The deletion suffix is removed before the
                                             ' compression suffix because names are stacked, e.g.
@@ -837,7 +835,7 @@ Public Class Common
                 End If
             End If
         ElseIf strSearch.Length < intMinSearch Then
-            staStatus = New Status(Status.StatusEnum.Error, ("Der Suchtext ist zu kurz."))
+            staStatus = New Status(Status.StatusEnum.Error, "Der Suchtext ist zu kurz.")
         Else
             ' The message lists the characters that are not allowed.
             staStatus = New Status(Status.StatusEnum.Error, String.Format("Der Suchtext enthält Zeichen, die in Dateinamen nicht erlaubt sind:{0}{1}", vbCrLf + vbCrLf, New String(System.IO.Path.GetInvalidPathChars())))
