@@ -33,8 +33,8 @@ Public Class frmRestore
     Private Sub frmRestore_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The list box holds names only; _lstPoints is searched by name later.
         _lstPoints = _bdrDir.GetRestorePoints(MiniBackup.Common.GetTargetRoot, True)
-        For Each le As MiniBackup.BackupDir.RestorePoint In _lstPoints
-            lstVersion.Items.Add(le.Name)
+        For Each rpPoint As MiniBackup.BackupDir.RestorePoint In _lstPoints
+            lstVersion.Items.Add(rpPoint.Name)
         Next
     End Sub
 #End Region
@@ -163,15 +163,15 @@ Public Class frmRestore
                     Dim boolReadFile As Boolean = True
 
                     'Löschmarker
-                    If file.EndsWith(".Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
+                    If file.EndsWith(BackupDir.DELETED_SUFFIX, StringComparison.OrdinalIgnoreCase) Then
                         If _boolRestoreDeleted Then
-                            strFileNeu = strFileNeu.Substring(0, strFileNeu.Length - ".Im_Quellverzeichnis_gelöscht".Length)
-                            strFileAlt = strFileAlt.Substring(0, strFileAlt.Length - ".Im_Quellverzeichnis_gelöscht".Length)
+                            strFileNeu = strFileNeu.Substring(0, strFileNeu.Length - BackupDir.DELETED_SUFFIX.Length)
+                            strFileAlt = strFileAlt.Substring(0, strFileAlt.Length - BackupDir.DELETED_SUFFIX.Length)
                             If MiniBackup.Common.IsDeletedMarker(fileold.FullName) Then boolReadFile = False
                         Else
                             boolReadFile = False
                             If MiniBackup.Common.IsDeletedMarker(fileold.FullName) Then
-                                Dim strTempOld As String = strFileNeu.Substring(0, strFileNeu.Length - ".Im_Quellverzeichnis_gelöscht".Length)
+                                Dim strTempOld As String = strFileNeu.Substring(0, strFileNeu.Length - BackupDir.DELETED_SUFFIX.Length)
                                 If Delimon.Win32.IO.File.Exists(strTempOld) Then
                                     With New Delimon.Win32.IO.FileInfo(strTempOld)
                                         ' The attributes are reset first so a read-only file from
@@ -183,12 +183,12 @@ Public Class frmRestore
                             End If
                         End If
                         'Hash-Datei
-                    ElseIf boolMD5 AndAlso file.EndsWith(".Priterex_MiniBackup_Prüfsummen.dat", StringComparison.OrdinalIgnoreCase) Then
+                    ElseIf boolMD5 AndAlso file.EndsWith(BackupDir.HASH_FILE_NAME, StringComparison.OrdinalIgnoreCase) Then
                         boolReadFile = False
                     End If
 
                     If boolReadFile Then
-                        Dim strStream As IO.Stream = Delimon.Win32.IO.File.OpenRead(file)
+                        Dim stmStream As IO.Stream = Delimon.Win32.IO.File.OpenRead(file)
                         Dim fileWrite As IO.Stream = Nothing
                         Dim fileinfo As Delimon.Win32.IO.FileInfo = Nothing
                         ' The source is checked under its stored name, before decompression. For
@@ -198,12 +198,12 @@ Public Class frmRestore
 
                         'MD5
                         If boolMD5 AndAlso dictHashes.ContainsKey(strhashcheck) Then
-                            If MiniBackup.Common.ComputeMD5(strStream).Equals(dictHashes(strhashcheck)) = False Then
+                            If MiniBackup.Common.ComputeMD5(stmStream).Equals(dictHashes(strhashcheck)) = False Then
                                 boolReadFile = False
                                 lstFailed.Add("Falsche Prüfsumme: " & file)
                             End If
                             ' Rewind after hashing so the copy starts at byte 0.
-                            strStream.Position = 0
+                            stmStream.Position = 0
                         ElseIf boolMD5 Then
                             lstFailed.Add("Die Prüfsumme wurde nicht gefunden: " & file)
                         End If
@@ -211,8 +211,8 @@ Public Class frmRestore
                         If boolReadFile Then
                             'GZip
                             If boolUnGZip Then
-                                If file.EndsWith(".gz", StringComparison.OrdinalIgnoreCase) OrElse file.EndsWith(".gz.Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
-                                    strStream = New ICSharpCode.SharpZipLib.GZip.GZipInputStream(strStream)
+                                If file.EndsWith(".gz", StringComparison.OrdinalIgnoreCase) OrElse file.EndsWith(".gz" & BackupDir.DELETED_SUFFIX, StringComparison.OrdinalIgnoreCase) Then
+                                    stmStream = New ICSharpCode.SharpZipLib.GZip.GZipInputStream(stmStream)
                                     strFileNeu = strFileNeu.Substring(0, strFileNeu.Length - ".gz".Length)
                                     ' Skips the bzip2 test so a .gz file is not unpacked twice.
                                     ' Example: "x.gz" is written as "x".
@@ -221,8 +221,8 @@ Public Class frmRestore
                             End If
                             'BZip2
                             If boolUnBZip2 Then
-                                If file.EndsWith(".bz2", StringComparison.OrdinalIgnoreCase) OrElse file.EndsWith(".bz2.Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
-                                    strStream = New ICSharpCode.SharpZipLib.BZip2.BZip2InputStream(strStream)
+                                If file.EndsWith(".bz2", StringComparison.OrdinalIgnoreCase) OrElse file.EndsWith(".bz2" & BackupDir.DELETED_SUFFIX, StringComparison.OrdinalIgnoreCase) Then
+                                    stmStream = New ICSharpCode.SharpZipLib.BZip2.BZip2InputStream(stmStream)
                                     strFileNeu = strFileNeu.Substring(0, strFileNeu.Length - ".bz2".Length)
                                 End If
                             End If
@@ -242,7 +242,7 @@ Write:
                                 If fileinfo.Exists Then Delimon.Win32.IO.File.Delete(strFileNeu)
                                 fileWrite = Delimon.Win32.IO.File.Open(strFileNeu, IO.FileMode.Create, IO.FileAccess.Write)
                                 Do
-                                    intRead = strStream.Read(bytBuffer, 0, bytBuffer.Length)
+                                    intRead = stmStream.Read(bytBuffer, 0, bytBuffer.Length)
                                     If intRead > 0 Then fileWrite.Write(bytBuffer, 0, intRead)
                                 Loop While intRead > 0 AndAlso _boolCancelRestore = False
                                 fileWrite.Flush()
@@ -277,7 +277,7 @@ Write:
                             End If
                         End If
 
-                        If strStream IsNot Nothing Then strStream.Close()
+                        If stmStream IsNot Nothing Then stmStream.Close()
                     End If
                 Next
 
@@ -287,7 +287,7 @@ Write:
                     For Each directory As String In Delimon.Win32.IO.Directory.GetDirectories(strBackup)
                         ' The incremental store is not restored as a folder; its points are
                         ' applied through IncrementalPoints.
-                        If (Delimon.Win32.IO.Path.GetFileName(directory).Equals(".Inkrementelle Sicherungen", StringComparison.OrdinalIgnoreCase)) = False Then
+                        If (Delimon.Win32.IO.Path.GetFileName(directory).Equals(BackupDir.INCREMENTAL_DIR_NAME, StringComparison.OrdinalIgnoreCase)) = False Then
                             Dim strNeu As String = Delimon.Win32.IO.Path.Combine(strTarget, Delimon.Win32.IO.Path.GetFileName(directory))
                             ' Checksum errors reach the caller only through lstFailed. The return
                             ' value reflects only directory creation and write errors.
@@ -333,8 +333,8 @@ Write:
 
         lstIncrementalPoints.Items.Clear()
         If lstIncremental IsNot Nothing AndAlso lstIncremental.Count > 0 Then
-            For Each versatz As MiniBackup.BackupDir.RestorePoint In lstIncremental
-                lstIncrementalPoints.Items.Add(versatz.Name)
+            For Each rpPoint As MiniBackup.BackupDir.RestorePoint In lstIncremental
+                lstIncrementalPoints.Items.Add(rpPoint.Name)
             Next
         End If
     End Sub

@@ -192,12 +192,12 @@ Public Class frmSettings
         Try
             ' Drive type is only checked for existing paths of the form "X:\". For other paths,
             ' such as UNC shares, RemovableDrive keeps its previous value. Any type other than
-            ' Fixed or Unknown (0) counts as removable, and failures are ignored so saving still
+            ' Fixed or Unknown counts as removable, and failures are ignored so saving still
             ' proceeds.
             If bdrDir.Path.Length >= 3 AndAlso bdrDir.Path.Substring(1, 2) = ":\" AndAlso Directory.Exists(bdrDir.Path) Then
-                Dim si As New System.IO.DriveInfo(bdrDir.Path.Substring(0, 1))
+                Dim drvSource As New System.IO.DriveInfo(bdrDir.Path.Substring(0, 1))
 
-                bdrDir.RemovableDrive = si.DriveType <> System.IO.DriveType.Fixed AndAlso si.DriveType <> 0
+                bdrDir.RemovableDrive = drvSource.DriveType <> System.IO.DriveType.Fixed AndAlso drvSource.DriveType <> System.IO.DriveType.Unknown
             End If
         Catch
         End Try
@@ -209,12 +209,12 @@ Public Class frmSettings
             SetDirectoryList(lstDirs, Nothing)
         Catch e As UnauthorizedAccessException
             If MsgBox("Die Einstellungen konnten nicht geändert werden, weil der Zugriff auf die Konfigurationsdatei verweigert wurde." & vbNewLine & vbNewLine & "Soll das Programm mit Administratorrechten neu gestartet werden?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                Dim strPS12APath As String = Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe")
+                Dim strExePath As String = Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe")
 
                 Me.Visible = False
 
                 Try
-                    Process.Start(New ProcessStartInfo(strPS12APath) With {.UseShellExecute = True, .Verb = "runas"}).WaitForExit()
+                    Process.Start(New ProcessStartInfo(strExePath) With {.UseShellExecute = True, .Verb = "runas"}).WaitForExit()
                     End
                 Catch ee As Exception
                     MsgBox("Konnte keine Administratorrechte erhalten." & vbNewLine & ee.Message, MsgBoxStyle.Critical, "Sicherungsverzeichnis ändern")
@@ -438,12 +438,12 @@ Public Class frmSettings
                         SetDirectoryList(lstNewDirs, Nothing)
                     Catch ex As UnauthorizedAccessException
                         If MsgBox("Das Sicherungsverzeichnis konnte nicht umgestellt werden, weil der Zugriff auf die Konfigurationsdatei verweigert wurde." & vbNewLine & vbNewLine & "Soll das Programm mit Administratorrechten neu gestartet werden?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Sicherungsverzeichnis ändern") = MsgBoxResult.Yes Then
-                            Dim strPS12APath As String = Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe")
+                            Dim strExePath As String = Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe")
 
                             Me.Visible = False
 
                             Try
-                                Process.Start(New ProcessStartInfo(strPS12APath) With {.UseShellExecute = True, .Verb = "runas"}).WaitForExit()
+                                Process.Start(New ProcessStartInfo(strExePath) With {.UseShellExecute = True, .Verb = "runas"}).WaitForExit()
                                 End
                             Catch ee As Exception
                                 MsgBox("Konnte keine Administratorrechte erhalten." & vbNewLine & ee.Message, MsgBoxStyle.Critical, "Sicherungsverzeichnis ändern")
