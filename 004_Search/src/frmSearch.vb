@@ -19,12 +19,11 @@ Public Class frmSearch
         ' The form is shown before the search starts, so the window is visible while results load.
         Me.Show()
         ' A path beginning with a drive colon, "\\" or "/" and rooted is searched as one exact file;
-        ' any other argument becomes a term search. The length check keeps strTest(1) in range.
+        ' any other argument becomes a term search. The length check keeps strFile(1) in range.
         If strFile IsNot Nothing AndAlso strFile.Length > 3 AndAlso strFile.IndexOfAny(IO.Path.GetInvalidPathChars) = -1 Then
-            Dim strTest As String = strFile
             Dim boolPart As Boolean
-            If strTest(1) = ":" OrElse strTest.StartsWith("\\") OrElse strTest.StartsWith("/") Then
-                boolPart = Not IO.Path.IsPathRooted(strTest)
+            If strFile(1) = ":" OrElse strFile.StartsWith("\\") OrElse strFile.StartsWith("/") Then
+                boolPart = Not IO.Path.IsPathRooted(strFile)
             Else
                 boolPart = True
             End If
@@ -194,7 +193,7 @@ Public Class frmSearch
 
     Private Sub txtSearchPart_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtSearchPart.KeyPress
         ' Enter starts the term search.
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = ControlChars.Cr Then
             btnSearchPart_Click(Nothing, Nothing)
         End If
     End Sub
@@ -221,8 +220,8 @@ Public Class frmSearch
             osOutput = File.Open(strSaveAs, Delimon.Win32.IO.FileMode.Create, Delimon.Win32.IO.FileAccess.ReadWrite, Delimon.Win32.IO.FileShare.None)
             ' The deleted marker is stripped only for the extension test below. The stream was
             ' already opened on the full strPath.
-            If strReadPath.EndsWith(".Im_Quellverzeichnis_gelöscht", StringComparison.OrdinalIgnoreCase) Then
-                strReadPath = strReadPath.Substring(0, strReadPath.Length - ".Im_Quellverzeichnis_gelöscht".Length)
+            If strReadPath.EndsWith(BackupDir.DELETED_SUFFIX, StringComparison.OrdinalIgnoreCase) Then
+                strReadPath = strReadPath.Substring(0, strReadPath.Length - BackupDir.DELETED_SUFFIX.Length)
             End If
             ' Decompress only when the compression suffix was added by the backup. Original
             ' "x.log" stored as "x.log.bz2" is unpacked, and so is "x.bz2" stored as "x.bz2.bz2";
