@@ -118,8 +118,8 @@ Public Class frmTray
 
         'WindowState laden:
         If Not Integer.TryParse(GetSetting("MiniBackup", "Tray", "WindowState", intWindowState.ToString), intWindowState) Then intWindowState = CInt(FormWindowState.Normal)
-        ' Only 0 to 2 are valid FormWindowState values. Of these, only Minimized is restored.
-        If intWindowState < 0 OrElse intWindowState > 2 Then intWindowState = CInt(FormWindowState.Normal)
+        ' Only Normal to Maximized are valid FormWindowState values. Of these, only Minimized is restored.
+        If intWindowState < FormWindowState.Normal OrElse intWindowState > FormWindowState.Maximized Then intWindowState = CInt(FormWindowState.Normal)
         ' Applied once the window is shown: Mono drops a state set on a window not yet mapped.
         If intWindowState = FormWindowState.Minimized Then Me.BeginInvoke(Sub() Me.WindowState = FormWindowState.Minimized)
 
@@ -316,7 +316,7 @@ Public Class frmTray
     ''' </summary>
     Private Function GetStatusNode(ByVal strNode As String, Optional strSubNode As String = "") As TreeNode
 
-        Dim tndResult As TreeNode = Nothing, tndGrandparent As TreeNode = Nothing, nodFind() As TreeNode
+        Dim tndResult As TreeNode = Nothing, tndSubNode As TreeNode = Nothing, nodFind() As TreeNode
         nodFind = trvStatus.Nodes.Find(strNode, False)
         If nodFind.Length > 0 Then tndResult = nodFind(0)
         If tndResult Is Nothing Then
@@ -326,12 +326,12 @@ Public Class frmTray
 
         If strSubNode.Length > 0 Then
             nodFind = tndResult.Nodes.Find(strSubNode, False)
-            If nodFind.Length > 0 Then tndGrandparent = nodFind(0)
-            If tndGrandparent Is Nothing Then
-                tndGrandparent = tndResult.Nodes.Add(strSubNode, strSubNode)
-                tndGrandparent.NodeFont = New Font(trvStatus.Font, FontStyle.Regular)
+            If nodFind.Length > 0 Then tndSubNode = nodFind(0)
+            If tndSubNode Is Nothing Then
+                tndSubNode = tndResult.Nodes.Add(strSubNode, strSubNode)
+                tndSubNode.NodeFont = New Font(trvStatus.Font, FontStyle.Regular)
             End If
-            GetStatusNode = tndGrandparent
+            GetStatusNode = tndSubNode
         End If
 
     End Function
